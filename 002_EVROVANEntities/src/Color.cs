@@ -1,0 +1,12 @@
+using System;
+
+namespace EVROVAN.Entities
+{
+    [Serializable()]
+    public class Color : EntityBase<int>
+    {
+        #region Constructors
+        
+        #endregion
+    }
+}

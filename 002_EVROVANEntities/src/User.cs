@@ -1,0 +1,12 @@
+using System;
+
+namespace EVROVAN.Entities
+{
+    [Serializable()]
+    public class User : EntityBase<int>
+    {
+        #region Constructors
+        
+        #endregion
+    }
+}

@@ -1,0 +1,9 @@
+Namespace Services.EventArgs
+''' <summary>
+''' Defines the event arguments for the MoveDownMediaInUserGallery event
+''' </summary>
+Public Class MoveDownMediaInUserGalleryCompletedEventArgs
+    Inherits MoveMediaInUserGalleryCompletedEventArgs
+
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+using EVROVAN.Dto.Responses.Cdi;
+using EVROVAN.Entities;
+using AutoMapper;
+
+namespace EVROVAN.Services.Implementations.Rest
+{
+    internal sealed partial class PartnerServiceMapping
+    {
+        private PartnerServiceMapping()
+        {
+        }
+
+
+    }
+}

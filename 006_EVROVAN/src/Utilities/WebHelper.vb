@@ -1,0 +1,56 @@
+Imports EVROVAN.Core
+Imports System.Collections.Generic
+
+Namespace Utilities
+	''' <summary>
+	''' A helper for doing web related tasks
+	''' </summary>
+	Friend NotInheritable Class WebHelper
+
+		'--------------------------------------------------------------------------------------------------------------------------
+		' Private variables
+		'--------------------------------------------------------------------------------------------------------------------------
+
+		Private Shared _Subsitutes As Dictionary(Of String, String)
+
+		'--------------------------------------------------------------------------------------------------------------------------
+		' Constructors
+		'--------------------------------------------------------------------------------------------------------------------------
+
+		Shared Sub New()
+
+			_Subsitutes = New Dictionary(Of String, String)()
+
+			' Order matters: the bare "\" removal must apply last, or it strips backslashes before
+			' these two pairs can turn them back into quotes.
+			_Subsitutes.Add("=\", "=""")
+			_Subsitutes.Add("\ ", """ ")
+			' Example: =\x\ y becomes ="x" y after the first two pairs, leaving no backslash for
+			' this one.
+			_Subsitutes.Add("\", "")
+		End Sub
+
+		''' <summary>
+		''' Private constructor to prevent unwanted instansiations
+		''' </summary>
+		Private Sub New()
+		End Sub
+
+		''' <summary>
+		''' Clears the html (Specificly silverlight bug with \="a" becoming =\"a"
+		''' </summary>
+		Public Shared Function ClearHtml(html As String) As String
+			' Nothing is returned unchanged rather than failing in Replace.
+			If html Is Nothing Then Return html
+
+			Dim subsitute As String
+
+			For Each subsitute In _Subsitutes.Keys
+				' Each pass works on the previous pass's output, so replacements chain.
+				html = html.Replace(subsitute, _Subsitutes(subsitute))
+			Next
+
+			Return html
+		End Function
+	End Class
+End Namespace
