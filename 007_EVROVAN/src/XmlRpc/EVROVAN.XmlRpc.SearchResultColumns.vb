@@ -41,11 +41,11 @@ Public NotInheritable Class SearchResultColumns
             list.Add(AvailableForSubscription)
         End If
 
-        If (order And Entities.SearchResultsColumns.Cat2) > 0 Then
+        If (order And Entities.SearchResultsColumns.ConceptualCategory) > 0 Then
             list.Add(Cat2)
         End If
 
-        If (order And Entities.SearchResultsColumns.Cat2Hierarchy) > 0 Then
+        If (order And Entities.SearchResultsColumns.ConceptualCategoryHierarchy) > 0 Then
             list.Add(Cat2Hierarchy)
         End If
 
@@ -81,19 +81,19 @@ Public NotInheritable Class SearchResultColumns
             list.Add(MediaTypeId)
         End If
 
-        If (order And Entities.SearchResultsColumns.NbDownloads) > 0 Then
+        If (order And Entities.SearchResultsColumns.NumberDownloads) > 0 Then
             list.Add(NbDownloads)
         End If
 
-        If (order And Entities.SearchResultsColumns.NbViews) > 0 Then
+        If (order And Entities.SearchResultsColumns.NumberViews) > 0 Then
             list.Add(NbViews)
         End If
 
-        If (order And Entities.SearchResultsColumns.Cat1) > 0 Then
+        If (order And Entities.SearchResultsColumns.RepresentiveCategory) > 0 Then
             list.Add(Cat1)
         End If
 
-        If (order And Entities.SearchResultsColumns.Cat1Hierarchy) > 0 Then
+        If (order And Entities.SearchResultsColumns.RepresentiveCategoryHierarchy) > 0 Then
             list.Add(Cat1Hierarchy)
         End If
 

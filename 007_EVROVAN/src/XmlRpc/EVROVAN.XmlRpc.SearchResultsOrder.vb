@@ -17,9 +17,9 @@ Public NotInheritable Class SearchResultsOrder
         Select Case order
             Case Entities.SearchResultsOrder.Creation
                 Return Creation
-            Case Entities.SearchResultsOrder.NbDownloads
+            Case Entities.SearchResultsOrder.DownloadNumbers
                 Return NbDownloads
-            Case Entities.SearchResultsOrder.Price1
+            Case Entities.SearchResultsOrder.Price
                 Return Price1
             Case Entities.SearchResultsOrder.Relevance
                 Return Relevance

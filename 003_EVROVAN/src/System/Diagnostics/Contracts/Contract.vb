@@ -1,11 +1,13 @@
 Imports EVROVAN
 Namespace Global.System.Diagnostics.Contracts
     ''' <summary>
-    ''' The body is empty, so a false condition neither throws TException nor has any other effect.
+    ''' The project's own stand-in for Code Contracts: a false condition throws TException, made
+    ''' with the user supplied string as its message argument.
     ''' </summary>
     Friend NotInheritable Class Contract
 
-        Public Shared Sub Requires(Of TException)(ByVal condition As Boolean, ByVal userSuppliedString As String, ByVal sourceText As String)
+        Public Shared Sub Requires(Of TException As Exception)(ByVal condition As Boolean, ByVal userSuppliedString As String, Optional ByVal sourceText As String = Nothing)
+            If Not condition Then Throw CType(Activator.CreateInstance(GetType(TException), userSuppliedString), TException)
         End Sub
 
     End Class

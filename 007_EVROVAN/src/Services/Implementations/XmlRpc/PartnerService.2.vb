@@ -39,11 +39,11 @@ Partial Public Class PartnerService
 
         Catch ex As Exception
             ' Only XML-RPC faults become a completed event, with Result False and the fault mapped
-            ' to Entities.Error. This needs an AutoMapper map for that pair. Any other exception
+            ' to [Error]. This needs an AutoMapper map for that pair. Any other exception
             ' goes to the caller.
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = userState})
+                OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = userState})
 
             Else
                 Throw
@@ -76,7 +76,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = data.Item3})
+                OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item3})
 
             Else
                 ' Non-fault exceptions leave the callback on the thread that completed the
@@ -135,7 +135,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = userState})
+                OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = userState})
 
             Else
                 Throw
@@ -163,7 +163,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = data.Item2})
+                OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item2})
 
             Else
                 Throw
@@ -216,7 +216,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = userState})
+                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = userState})
 
             Else
                 Throw
@@ -244,7 +244,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = userState})
+                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = userState})
 
             Else
                 Throw
@@ -277,7 +277,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = data.Item2})
+                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item2})
 
             Else
                 Throw
@@ -326,7 +326,7 @@ Partial Public Class PartnerService
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim faultEx = CType(ex, XmlRpcFaultException)
-                OnGetCountriesCompleted(New GetCountriesCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, Entities.Error)(faultEx), .Result = False, .UserState = userState})
+                OnGetCountriesCompleted(New GetCountriesCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = userState})
 
             Else
                 Throw

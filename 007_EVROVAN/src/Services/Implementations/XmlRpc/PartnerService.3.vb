@@ -13,7 +13,6 @@ Partial Public Class PartnerService
     Inherits BaseService
     Implements IPartnerService
 
-    Protected Property MediaDataProxy As IMediaData
 
     Private Sub GetCountriesCallBack(asr As IAsyncResult)
         Dim result = DirectCast(asr, XmlRpcAsyncResult)

@@ -21,7 +21,6 @@ Namespace Services.Implementations.XmlRpc
         ''' which is rethrown rather than reported through an event.
         ''' </summary>
         Protected Property MediaDataProxy As EVROVAN.XmlRpc.Interfaces.IMediaData
-        Protected Property UserProxy As EVROVAN.XmlRpc.Interfaces.IUser
 
         ''' <summary>
         ''' Completion callback for the galleries request. The End call must run before anything is
@@ -180,6 +179,38 @@ Namespace Services.Implementations.XmlRpc
         End Sub
 
         Public Event GetMediaCompFromMediaUrlCompleted As IPartnerService.GetMediaCompFromMediaUrlCompletedEventHandler Implements IPartnerService.GetMediaCompFromMediaUrlCompleted
+
+        ''' <summary>
+        ''' A plain HTTP GET of the comp's URL, cached by URL. A body starting with "Bad" is the
+        ''' service's error 101 rather than image data.
+        ''' </summary>
+        Public Function GetMediaCompFromMediaUrl(url As String) As Byte() Implements IPartnerService.GetMediaCompFromMediaUrl
+            Dim imageArray = GetResultFromCache(Of Byte())("GetMediaCompFromMediaUrl", url)
+            If imageArray Is Nothing Then
+                imageArray = New WebClient().DownloadData(url)
+                If imageArray.Length >= 3 AndAlso Encoding.ASCII.GetString(imageArray, 0, 3) = "Bad" Then
+                    Throw New TelrolinException(Utilities.TelrolinErrorMessages.GetMessageByErrorCode("101")) With {.Code = "101"}
+                End If
+                SetResultInCache("GetMediaCompFromMediaUrl", imageArray, url)
+            End If
+            Return imageArray
+        End Function
+
+        Public Sub GetMediaCompFromMediaUrlAsync(url As String, userState As Object) Implements IPartnerService.GetMediaCompFromMediaUrlAsync
+            Threading.ThreadPool.QueueUserWorkItem(
+                Sub()
+                    Dim e As New GetMediaCompFromMediaUrlCompletedEventArgs With {.Url = url, .UserState = userState}
+                    Try
+                        e.ImageArray = GetMediaCompFromMediaUrl(url)
+                        e.Result = True
+                    Catch ex As TelrolinException
+                        e.Error = New [Error] With {.Code = ex.Code, .Message = ex.Message}
+                    Catch ex As WebException
+                        e.Error = New [Error] With {.Code = "", .Message = ex.Message}
+                    End Try
+                    RaiseEvent GetMediaCompFromMediaUrlCompleted(Me, e)
+                End Sub)
+        End Sub
 
         Public Function LoginUser(ByVal username As String, ByVal password As String) As String Implements IPartnerService.LoginUser
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(username), "Username must be not null!")

@@ -40,8 +40,8 @@ Namespace Services.Implementations.XmlRpc
                                              ByRef numberOfResults As Integer,
                                              Optional ByVal pageNumber As Integer = 1,
                                              Optional ByVal mediaPerPage As Integer = 32,
-                                             Optional ByVal thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Medium,
-                                             Optional ByVal detailLevel As SearchDetailLevel = SearchDetailLevel.IdsOnly) As IEnumerable(Of Media) Implements IPartnerService.GetUserGalleryMedias
+                                             Optional ByVal thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Size110,
+                                             Optional ByVal detailLevel As SearchDetailLevel = SearchDetailLevel.Base) As IEnumerable(Of Media) Implements IPartnerService.GetUserGalleryMedias
 
             ' The typed Requires form throws the named exception type with this message when the
             ' condition is false.
@@ -81,7 +81,7 @@ Namespace Services.Implementations.XmlRpc
                                                                                    mediaPerPage,
                                                                                    Global.EVROVAN.XmlRpc.SearchThumbnailSize.FromEntitySize(thumbnailSize),
                                                                                    If(galleryId Is Nothing, String.Empty, galleryId),
-                                                                                   If(detailLevel = SearchDetailLevel.IdsOnly, 0, 1))
+                                                                                   If(detailLevel = SearchDetailLevel.Base, 0, 1))
 
                     ' A response without nb_results gives -1, so callers must treat a negative
                     ' count as unknown rather than zero.
@@ -131,8 +131,8 @@ Namespace Services.Implementations.XmlRpc
                                              ByVal userState As Object,
                                              Optional ByVal pageNumber As Integer = 1,
                                              Optional ByVal mediaPerPage As Integer = 32,
-                                             Optional ByVal thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Medium,
-                                             Optional ByVal detailLevel As SearchDetailLevel = SearchDetailLevel.IdsOnly) Implements IPartnerService.GetUserGalleryMediasAsync
+                                             Optional ByVal thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Size110,
+                                             Optional ByVal detailLevel As SearchDetailLevel = SearchDetailLevel.Base) Implements IPartnerService.GetUserGalleryMediasAsync
 
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(sessionId),
                                                         "SessionId must be not null.")

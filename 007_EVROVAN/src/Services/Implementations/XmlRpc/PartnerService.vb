@@ -63,8 +63,6 @@ Namespace Services.Implementations.XmlRpc
             UserProxy = CreateProxy(Of IUser)()
         End Sub
 
-        Protected Property MediaDataProxy As IMediaData
-        Protected Property UserProxy As IUser
 
 #End Region
 

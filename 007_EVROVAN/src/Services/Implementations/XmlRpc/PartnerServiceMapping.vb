@@ -54,12 +54,12 @@ Namespace Services.Implementations.XmlRpc
                                                                           If (a.ContainsKey("state")) Then
                                                                               Dim state As String = a("state").ToString()
                                                                               If (state = "0") Then
-                                                                                  Return Entities.GalleryType.Collection
+                                                                                  Return Entities.GalleryType.Folder
                                                                               ElseIf (state = "1") Then
                                                                                   Return Entities.GalleryType.Lightbox
                                                                               End If
                                                                           End If
-                                                                          Return Entities.GalleryType.Undefined
+                                                                          Return Entities.GalleryType.Unknown
                                                                       End Function)) _
                 .ForMember(Function(a) a.Thumbnail, Sub(x) x.ResolveUsing(Function(a)
                                                                               Dim thumbnail As Entities.Image = Nothing

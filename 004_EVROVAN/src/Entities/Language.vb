@@ -1,0 +1,6 @@
+Namespace Entities
+    <Serializable()> _
+    Public Class Language
+        Inherits EntityBase(Of Integer)
+    End Class
+End Namespace
