@@ -89,5 +89,11 @@ Inherits EntityBase(Of Int32)
     ''' Gets or Sets Image Association Link
     ''' </summary>
     Public Property AffiliationLink As String
+
+    Public Property Country As Country
+    Public Property Width As Nullable(Of Int32)
+    Public Property Height As Nullable(Of Int32)
+    Public Property HasReleases As Nullable(Of Boolean)
+    Public Property AvailableForSubscription As Nullable(Of Boolean)
 End Class
 End Namespace

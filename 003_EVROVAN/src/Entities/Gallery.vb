@@ -6,6 +6,10 @@ Namespace Entities
 Public Class Gallery
 Inherits EntityBase(Of String)
 
+    Public Sub New()
+        [Type] = GalleryType.Unknown
+    End Sub
+
     ''' <summary>
     ''' Gets or Sets the Number of Images in Gallery
     ''' </summary>

@@ -29,6 +29,8 @@ Public Class LicenseDetail
     ''' </summary>
     Public Property DisplayAbbreviation As String
 
+    Public Property DisplayAbbreviationLocal As String
+
     ''' <summary>
     ''' Gets or Set the Width/Height ratio
     ''' </summary>

@@ -5,6 +5,15 @@ Namespace Entities
 <Serializable>
 Public Class SearchFilters
 
+    Public Sub New()
+        ContentType = SearchResultsContentType.All
+        Licenses = SearchResultsLicense.All
+        Orientation = SearchOrientation.All
+        Age = SearchResultsAge.All
+        VideoDuration = SearchVideoDuration.All
+        MaxXSPrice = SearchXSPrice.All
+    End Sub
+
 
     ''' <summary>
     ''' Gets or Sets one or both types: photo and/or illustration or both
@@ -45,5 +54,8 @@ Public Class SearchFilters
 	''' Represents Media Age
 	''' </summary>
     Public Property Age As SearchResultsAge
+    Public Property VideoDuration As SearchVideoDuration
+    Public Property MaxXSPrice As SearchXSPrice
+    Public Property MaxXPrice As Integer?
 End Class
 End Namespace

@@ -5,6 +5,13 @@ Namespace Entities
     ''' </summary>
     <Serializable()> _
     Public Class SearchRequest
+        Public Sub New()
+            LanguageID = Languages.EnglishUS
+            MaximumResult = 32
+            ThumbnailSize = SearchThumbnailSize.Size110
+            DetailLevel = SearchDetailLevel.Base
+        End Sub
+
         Public Property LanguageID As Integer
         Public Property Words As String
         Public Property CreatorId As Integer?

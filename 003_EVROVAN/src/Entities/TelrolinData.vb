@@ -10,7 +10,7 @@ Public Class TelrolinData
     ''' Creates a new instance of TelrolinData
     ''' </summary>
     Public Sub New()
-
+        _Languages = New List(Of Language)()
     End Sub
 #End Region
 #Region "Member Variables"

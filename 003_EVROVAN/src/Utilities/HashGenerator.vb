@@ -9,6 +9,20 @@ Friend NotInheritable Class HashGenerator
     Private Shared ReadOnly locker As Object = New Object()
 
 #Region "Methods"
+
+    ''' <summary>
+    ''' The REST key: the API key, the operation, the lower-cased request URL and, when given, the
+    ''' session id, joined by underscores.
+    ''' </summary>
+    Public Shared Function GenerateKey(ByVal apiKey As String, ByVal operationName As String, ByVal requestUrl As String, Optional ByVal username As String = Nothing) As String
+        Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(apiKey), "ApiKey must be not null")
+        Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(operationName), "operationName must be not null")
+        Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(requestUrl), "requestUrl must be not null")
+
+        Dim key As String = String.Format("{0}_{1}_{2}", apiKey, operationName, requestUrl.ToLower())
+        If Not String.IsNullOrEmpty(username) Then key &= "_" & username
+        Return key
+    End Function
     ''' <summary>
     ''' The key is the MD5 of the object's BinaryFormatter bytes, so sourceObject must be
     ''' serializable or Serialize throws.

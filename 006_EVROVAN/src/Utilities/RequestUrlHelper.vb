@@ -241,14 +241,14 @@ Namespace Utilities
             ' This matches the getCategories1 and getCategories2 endpoints.
             AppendParameter(strBuilder, "search_parameters[cat1_id]", Function() request.RepresentativeCategoryId.Value, Function() request.RepresentativeCategoryId.HasValue)
 
-            ' The order is sent only when it differs from CreationDate. The conversion to the Rest
+            ' The order is sent only when it differs from Creation. The conversion to the Rest
             ' value runs even when the parameter is skipped.
-            AppendParameter(strBuilder, "search_parameters[order]", Entities.Rest.SearchResultsOrder.FromEntityOrder(request.ResultsOrderCriteria), Function() request.ResultsOrderCriteria <> SearchResultsOrder.CreationDate)
+            AppendParameter(strBuilder, "search_parameters[order]", Entities.Rest.SearchResultsOrder.FromEntityOrder(request.ResultsOrderCriteria), Function() request.ResultsOrderCriteria <> SearchResultsOrder.Creation)
             AppendParameter(strBuilder, "search_parameters[serie_id]", Function() request.SerieId.Value, Function() request.SerieId.HasValue)
             AppendParameter(strBuilder, "search_parameters[similia_id]", Function() request.SimiliaId.Value, Function() request.SimiliaId.HasValue)
-            ' The thumbnail size is sent only when it is not Small. As with order, the conversion
+            ' The thumbnail size is sent only when it is not Size110. As with order, the conversion
             ' runs before the check.
-            AppendParameter(strBuilder, "search_parameters[thumbnail_size]", Entities.Rest.SearchThumbnailSize.FromEntitySize(request.ThumbnailSize), Function() request.ThumbnailSize <> SearchThumbnailSize.Small)
+            AppendParameter(strBuilder, "search_parameters[thumbnail_size]", Entities.Rest.SearchThumbnailSize.FromEntitySize(request.ThumbnailSize), Function() request.ThumbnailSize <> SearchThumbnailSize.Size110)
             AppendParameter(strBuilder, "search_parameters[words]", request.Words, Function() Not String.IsNullOrEmpty(request.Words))
 
             ' With Filters set to Nothing, no filter parameter is added and only the plain search
@@ -269,13 +269,13 @@ Namespace Utilities
                 ' This works like content_type: at most one license key goes out, matching the
                 ' single Licenses value, and All sends none. The key names are kept exactly as
                 ' written because the service matches them literally.
-                AppendParameter(strBuilder, "search_parameters[filters][licence_E:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.Enhanced) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_L:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.SubscriptionPlan) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_V_HD1080:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.FTVideoHD1080) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_V_HD720:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.FTVideoHD720) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_X:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.Extended) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_XL:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.ExtendedStandard) And (Not request.Filters.Licenses = SearchResultsLicense.All))
-                AppendParameter(strBuilder, "search_parameters[filters][license_XXL:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.ExtendedGlobalDistribution) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][licence_E:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.E) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_L:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.L) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_V_HD1080:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.VHD1080) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_V_HD720:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.VHD720) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_X:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.X) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_XL:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.XL) And (Not request.Filters.Licenses = SearchResultsLicense.All))
+                AppendParameter(strBuilder, "search_parameters[filters][license_XXL:on]", "1", Function() (request.Filters.Licenses = SearchResultsLicense.XXL) And (Not request.Filters.Licenses = SearchResultsLicense.All))
 
                 ' The same key is appended under exclusive conditions, so it is sent at most once.
                 ' Any other orientation value sends no orientation parameter.
@@ -290,16 +290,16 @@ Namespace Utilities
                 AppendParameter(strBuilder, "search_parameters[filters][age]", "6m", Function() request.Filters.Age = SearchResultsAge.SixMonths)
                 AppendParameter(strBuilder, "search_parameters[filters][age]", "2y", Function() request.Filters.Age = SearchResultsAge.TwoYears)
 
-                ' Any is sent explicitly as "0", unlike orientation and age, where an unlisted
+                ' All is sent explicitly as "0", unlike orientation and age, where an unlisted
                 ' value sends nothing.
-                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "0", Function() request.Filters.VideoDuration = SearchVideoDuration.Any)
-                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "10", Function() request.Filters.VideoDuration = SearchVideoDuration.LessThan10Seconds)
-                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "20", Function() request.Filters.VideoDuration = SearchVideoDuration.LessThan20Seconds)
-                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "30", Function() request.Filters.VideoDuration = SearchVideoDuration.LessThan30Seconds)
+                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "0", Function() request.Filters.VideoDuration = SearchVideoDuration.All)
+                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "10", Function() request.Filters.VideoDuration = SearchVideoDuration.From0To10Seconds)
+                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "20", Function() request.Filters.VideoDuration = SearchVideoDuration.From10To20Seconds)
+                AppendParameter(strBuilder, "search_parameters[filters][video_duration]", "30", Function() request.Filters.VideoDuration = SearchVideoDuration.From20To30Seconds)
 
-                ' Free maps to "1" and Premium to "2". Any other MaxXSPrice sends nothing.
-                AppendParameter(strBuilder, "search_parameters[filters][max_price_xs]", "1", Function() request.Filters.MaxXSPrice = SearchXSPrice.Free)
-                AppendParameter(strBuilder, "search_parameters[filters][max_price_xs]", "2", Function() request.Filters.MaxXSPrice = SearchXSPrice.Premium)
+                ' EqualsTo1 maps to "1" and LessThan2 to "2". Any other MaxXSPrice sends nothing.
+                AppendParameter(strBuilder, "search_parameters[filters][max_price_xs]", "1", Function() request.Filters.MaxXSPrice = SearchXSPrice.EqualsTo1)
+                AppendParameter(strBuilder, "search_parameters[filters][max_price_xs]", "2", Function() request.Filters.MaxXSPrice = SearchXSPrice.LessThan2)
                 ' The deferred lambda keeps MaxXPrice.Value from being read when it is empty.
                 AppendParameter(strBuilder, "search_parameters[filters][max_price_x]", Function() request.Filters.MaxXPrice.Value, Function() request.Filters.MaxXPrice.HasValue)
             End If

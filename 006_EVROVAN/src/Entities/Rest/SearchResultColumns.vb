@@ -23,35 +23,35 @@ Public NotInheritable Class SearchResultColumns
       "nb_results"
     }
 
-    If (order And SearchResultsColumns.AFFILIATION_LINK) > 0 Then
+    If (order And SearchResultsColumns.AffiliationLink) > 0 Then
       columnList.Add(AffiliationLink)
     End If
 
-    If (order And SearchResultsColumns.AVAILABLE_FOR_SUBSCRIPTION) > 0 Then
+    If (order And SearchResultsColumns.AvailableForSubscription) > 0 Then
       columnList.Add(AvailableForSubscription)
     End If
 
-    If (order And SearchResultsColumns.CAT2) > 0 Then
+    If (order And SearchResultsColumns.ConceptualCategory) > 0 Then
       columnList.Add(Cat2)
     End If
 
-    If (order And SearchResultsColumns.CAT2_HIERARCHY) > 0 Then
+    If (order And SearchResultsColumns.ConceptualCategoryHierarchy) > 0 Then
       columnList.Add(Cat2Hierarchy)
     End If
 
-    If (order And SearchResultsColumns.CREATION_DATE) > 0 Then
+    If (order And SearchResultsColumns.CreationDate) > 0 Then
       columnList.Add(CreationDate)
     End If
 
-    If (order And SearchResultsColumns.CREATOR_ID) > 0 Then
+    If (order And SearchResultsColumns.CreatorId) > 0 Then
       columnList.Add(CreatorId)
     End If
 
-    If (order And SearchResultsColumns.CREATOR_NAME) > 0 Then
+    If (order And SearchResultsColumns.CreatorName) > 0 Then
       columnList.Add(CreatorName)
     End If
 
-    If (order And SearchResultsColumns.FLV_URL) > 0 Then
+    If (order And SearchResultsColumns.FlvUrl) > 0 Then
       columnList.Add(FlvUrl)
     End If
 
@@ -67,79 +67,79 @@ Public NotInheritable Class SearchResultColumns
       columnList.Add(Licenses)
     End If
 
-    If (order And SearchResultsColumns.MEDIA_TYPE_ID) > 0 Then
+    If (order And SearchResultsColumns.MediaTypeId) > 0 Then
       columnList.Add(MediaTypeId)
     End If
 
     ' NB_DOWNLOADS and NB_VIEWS add column names here; SearchResultsOrder has the same texts as
     ' sort keys.
-    If (order And SearchResultsColumns.NB_DOWNLOADS) > 0 Then
+    If (order And SearchResultsColumns.NumberDownloads) > 0 Then
       columnList.Add(NbDownloads)
     End If
 
-    If (order And SearchResultsColumns.NB_VIEWS) > 0 Then
+    If (order And SearchResultsColumns.NumberViews) > 0 Then
       columnList.Add(NbViews)
     End If
 
     ' The entity names CATEGORY and CATEGORY_HIERARCHY map to the cat1 columns, while CAT2 keeps
     ' its number.
-    If (order And SearchResultsColumns.CATEGORY) > 0 Then
+    If (order And SearchResultsColumns.RepresentiveCategory) > 0 Then
       columnList.Add(Cat1)
     End If
 
-    If (order And SearchResultsColumns.CATEGORY_HIERARCHY) > 0 Then
+    If (order And SearchResultsColumns.RepresentiveCategoryHierarchy) > 0 Then
       columnList.Add(Cat1Hierarchy)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_110_HEIGHT) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail110Height) > 0 Then
       columnList.Add(Thumbnail110Height)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_110_URL) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail110Url) > 0 Then
       columnList.Add(Thumbnail110Url)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_110_WIDTH) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail110Width) > 0 Then
       columnList.Add(Thumbnail110Width)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_30_HEIGHT) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail30Height) > 0 Then
       columnList.Add(Thumbnail30Height)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_30_URL) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail30Url) > 0 Then
       columnList.Add(Thumbnail30Url)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_30_WIDTH) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail30Width) > 0 Then
       columnList.Add(Thumbnail30Width)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_400_HEIGHT) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail400Height) > 0 Then
       columnList.Add(Thumbnail400Height)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_400_URL) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail400Url) > 0 Then
       columnList.Add(Thumbnail400Url)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_400_WIDTH) > 0 Then
+    If (order And SearchResultsColumns.Thumbnail400Width) > 0 Then
       columnList.Add(Thumbnail400Width)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_HEIGHT) > 0 Then
+    If (order And SearchResultsColumns.ThumbnailHeight) > 0 Then
       columnList.Add(ThumbnailHeight)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_HTML_TAG) > 0 Then
+    If (order And SearchResultsColumns.ThumbnailHtmlTag) > 0 Then
       columnList.Add(ThumbnailHtmlTag)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_URL) > 0 Then
+    If (order And SearchResultsColumns.ThumbnailUrl) > 0 Then
       columnList.Add(ThumbnailUrl)
     End If
 
-    If (order And SearchResultsColumns.THUMBNAIL_WIDTH) > 0 Then
+    If (order And SearchResultsColumns.ThumbnailWidth) > 0 Then
       columnList.Add(ThumbnailWidth)
     End If
 

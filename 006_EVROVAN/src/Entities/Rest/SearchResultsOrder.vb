@@ -18,10 +18,10 @@ Public NotInheritable Class SearchResultsOrder
       Case entities.SearchResultsOrder.Creation
         Return Creation
 
-      Case entities.SearchResultsOrder.NbDownloads
+      Case entities.SearchResultsOrder.DownloadNumbers
         Return NbDownloads
 
-      Case entities.SearchResultsOrder.Price1
+      Case entities.SearchResultsOrder.Price
         Return Price1
 
       Case entities.SearchResultsOrder.Relevance

@@ -172,9 +172,9 @@ Partial Public Class PartnerService
     Public Event GetSearchResultsCompleted As Interfaces.IPartnerService.GetSearchResultsCompletedEventHandler Implements Interfaces.IPartnerService.GetSearchResultsCompleted
 
     Public Sub GetSearchResultsAsync(ByVal request As SearchRequest, ByVal userState As Object, Optional usecache As Boolean = False) Implements Interfaces.IPartnerService.GetSearchResultsAsync
-        ' Without explicit columns, SearchResultsColumns.AllNonJson is requested. It is also part
+        ' Without explicit columns, SearchResultsColumns.All is requested. It is also part
         ' of the cache key.
-        Me.GetSearchResultsAsync(request, SearchResultsColumns.AllNonJson, userState, usecache)
+        Me.GetSearchResultsAsync(request, SearchResultsColumns.All, userState, usecache)
     End Sub
 
     Public Sub GetSearchResultsAsync(ByVal request As SearchRequest, ByVal columns As SearchResultsColumns, ByVal userState As Object, Optional usecache As Boolean = False) Implements Interfaces.IPartnerService.GetSearchResultsAsync

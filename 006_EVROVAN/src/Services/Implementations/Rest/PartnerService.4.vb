@@ -323,7 +323,6 @@ Namespace Services.Implementations.Rest
 #End Region
 
 #Region "GetUserStatsAsync"
-        Public Event GetUserStatsCompleted As EVROVAN.Services.Interfaces.IPartnerService.GetUserStatsCompletedEventHandler Implements EVROVAN.Services.Interfaces.IPartnerService.GetUserStatsCompleted
 
         Public Sub GetUserStatsAsync(sessionId As String, userState As Object) Implements EVROVAN.Services.Interfaces.IPartnerService.GetUserStatsAsync
             Try

@@ -150,7 +150,7 @@ Namespace Services.Implementations.Rest
         ''' <param name="thumbnailSize">The thumbnail size of the returned medias.</param>
         ''' <param name="detailLevel">The detail level of the returned medias.</param>
         Public Sub GetUserGalleryMediasAsync(sessionId As String, galleryId As String, userState As Object, Optional pageNumber As Int32 = 1, Optional mediaPerPage As Int32 = 32,
-                                                Optional thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Size1, Optional detailLevel As SearchDetailLevel = SearchDetailLevel.Basic) Implements IPartnerService.GetUserGalleryMediasAsync
+                                                Optional thumbnailSize As SearchThumbnailSize = SearchThumbnailSize.Size110, Optional detailLevel As SearchDetailLevel = SearchDetailLevel.Base) Implements IPartnerService.GetUserGalleryMediasAsync
             Try
                 Dim medias As IEnumerable(Of Media) = Nothing
                 Dim numberOfResults As Integer

@@ -74,14 +74,14 @@ Namespace Services.Implementations.Rest
                     End Function)) _
                .ForMember(Function(a As Gallery) a.Type, Sub(x) x.ResolveUsing(
                     Function(a As JsonObject) As Object
-                        ' A state of 0 maps to MyGalleries and 1 maps to FamousGalleries. Any
+                        ' A state of 0 maps to Lightbox and 1 maps to Folder. Any
                         ' other state, or no state key at all, falls through to Unknown.
                         If (a.ContainsKey("state")) Then
                             Select Case a.GetValue(Of Integer)("state", Nothing)
                                 Case 0
-                                    Return GalleryType.MyGalleries
+                                    Return GalleryType.Lightbox
                                 Case 1
-                                    Return GalleryType.FamousGalleries
+                                    Return GalleryType.Folder
                             End Select
                         End If
                         Return GalleryType.Unknown
@@ -496,7 +496,7 @@ Namespace Services.Implementations.Rest
                                 ' how to read the period keys.
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(
                                     New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(a.Item1("member_viewed_photos"), a.Item2, a.Item3))
-                            Case UserStatsType.ViewedPhotos
+                            Case UserStatsType.MemberViewedPhotos
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(a)
                             Case Else
                                 Return Nothing
@@ -508,7 +508,7 @@ Namespace Services.Implementations.Rest
                             Case UserStatsType.All
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(
                                     New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(a.Item1("member_earned_credits"), a.Item2, a.Item3))
-                            Case UserStatsType.EarnedCredits
+                            Case UserStatsType.MemberEarnedCredits
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(a)
                             Case Else
                                 Return Nothing
@@ -520,7 +520,7 @@ Namespace Services.Implementations.Rest
                             Case UserStatsType.All
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(
                                     New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(a.Item1("member_downloaded_photos"), a.Item2, a.Item3))
-                            Case UserStatsType.DownloadedPhotos
+                            Case UserStatsType.MemberDownloadedPhotos
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(a)
                             Case Else
                                 Return Nothing
@@ -532,7 +532,7 @@ Namespace Services.Implementations.Rest
                             Case UserStatsType.All
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(
                                     New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(a.Item1("member_bought_photos"), a.Item2, a.Item3))
-                            Case UserStatsType.BoughtPhotos
+                            Case UserStatsType.MemberBoughtPhotos
                                 Return Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStatsData)(a)
                             Case Else
                                 Return Nothing
