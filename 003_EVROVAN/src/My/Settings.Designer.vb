@@ -12,6 +12,22 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.telrolin.com/Xmlrpc/rpc")> _
+        Public ReadOnly Property XmlRpcUrl() As String
+            Get
+                Return CType(Me("XmlRpcUrl"), String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://api.telrolin.com/Rest/1/")> _
+        Public ReadOnly Property RestBaseUrl() As String
+            Get
+                Return CType(Me("RestBaseUrl"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 

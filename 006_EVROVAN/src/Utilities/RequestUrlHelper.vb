@@ -17,10 +17,10 @@ Namespace Utilities
         End Sub
 
         ''' <summary>
-        ''' Every url begins with this base. Paths are appended without a leading "/", so the
+        ''' Every url begins with this base, the RestBaseUrl setting. Paths are appended without a leading "/", so the
         ''' trailing "/" must stay.
         ''' </summary>
-        Private Shared _BaseUrl As String = "http://api.telrolin.com/Rest/1/"
+        Private Shared _BaseUrl As String = My.Settings.RestBaseUrl
 
 #Region "Main"
         ''' <summary>

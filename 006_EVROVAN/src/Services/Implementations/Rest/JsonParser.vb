@@ -203,6 +203,7 @@ Friend Class JsonParser
         Dim jsonObjectList As New List(Of JsonObject)
         Dim startIndex As Integer
         Dim endIndex As Integer
+        Dim hasMoreItems As Boolean
 
         'Trim Square braces [ ] from starting and ending of propertyValue
         If propertyValue.StartsWith("[") Then
@@ -233,12 +234,13 @@ Friend Class JsonParser
 
                 ' The cut keeps the separating comma, which the next scan passes over because it
                 ' only starts at "{".
-                If endIndex < propertyValue.Length - 1 Then
+                hasMoreItems = endIndex < propertyValue.Length - 1
+                If hasMoreItems Then
                     ' lets extract the substring from the last one
                     propertyValue = propertyValue.Substring(endIndex + 1)
                 End If
                 '  successive items
-            Loop While endIndex < propertyValue.Length - 1
+            Loop While hasMoreItems
 
         End If
 

@@ -249,19 +249,17 @@ Namespace Services.Implementations.Rest
                     End Function)) _
                 .ForMember(Function(a As Media) a.ConceptualCategory, Sub(x) x.ResolveUsing(
                     Function(a As JsonObject) As Object
-                        Dim c As JsonObject = a.GetValue(Of JsonObject)("cat1_hierarchy", Nothing)
+                        Dim c As JsonObject = a.GetValue(Of JsonObject)("cat2", Nothing)
                         If (c IsNot Nothing) Then
-                            Dim e = (From v In c.OfType(Of JsonObject) Select Mapper.Map(Of JsonObject, Category)(v))
-                            Return e
+                            Return Mapper.Map(Of JsonObject, Category)(c)
                         End If
                         Return Nothing
                     End Function)) _
                 .ForMember(Function(a As Media) a.RepresentativeCategory, Sub(x) x.ResolveUsing(
                     Function(a As JsonObject) As Object
-                        Dim c As JsonObject = a.GetValue(Of JsonObject)("cat2_hierarchy", Nothing)
+                        Dim c As JsonObject = a.GetValue(Of JsonObject)("cat1", Nothing)
                         If (c IsNot Nothing) Then
-                            Dim e = (From v In c.OfType(Of JsonObject) Select Mapper.Map(Of JsonObject, Category)(v))
-                            Return e
+                            Return Mapper.Map(Of JsonObject, Category)(c)
                         End If
                         Return Nothing
                     End Function)) _

@@ -99,6 +99,7 @@ Namespace Services.Implementations.XmlRpc
         Protected Function CreateProxy(Of T)() As T
             ' Generates a proxy class at runtime from the XML-RPC attributes declared on T.
             Dim client As T = XmlRpcProxyGen.Create(Of T)()
+            DirectCast(client, IXmlRpcProxy).Url = My.Settings.XmlRpcUrl
             Return CTypeDynamic(Of T)(client)
         End Function
 
