@@ -38,6 +38,12 @@ PERIODS = {'today': (0, 0), 'yesterday': (1, 1), 'one_day': (1, 0), 'two_days': 
            'three_days': (3, 0), 'one_week': (7, 0), 'one_month': (31, 0)}
 MONTHS = ['January', 'February', 'March', 'April', 'May', 'June', 'July', 'August', 'September',
           'October', 'November', 'December']
+MESSAGES = {'2': 'Failed to parse request', '10': 'Missing API Key', '11': 'Invalid API Key',
+            '020': 'Missing Session Token', '021': 'Invalid Session Token', '31': 'Invalid Method',
+            '100': 'Missing Media ID', '101': 'Invalid Media ID', '2001': 'Invalid Language ID',
+            '2101': 'Invalid Thumbnail Size', '301': 'Invalid Category ID', '5001': 'Invalid Tag Type',
+            '601': 'Invalid Color ID', '4002': 'Bad Login or Password', '2401': 'Invalid Gallery ID',
+            '2301': 'Invalid Gallery Name', '2402': 'Unknown media ID'}
 COMP = base64.b64decode('iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8BQDwAEhQGAhKmMIQAAAABJRU5ErkJggg==')
 
 
@@ -448,7 +454,7 @@ class Dispatcher(SimpleXMLRPCDispatcher):
         try:
             return super()._dispatch(method, params)
         except ApiError as e:
-            raise xmlrpc.client.Fault(int(e.code), 'Error ' + e.code)
+            raise xmlrpc.client.Fault(int(e.code), MESSAGES.get(e.code, 'Internal error'))
         except TypeError:
             raise xmlrpc.client.Fault(2, 'Failed to parse request')
 

@@ -1,14 +1,68 @@
 // Stand-in for XML-RPC.NET (CookComputing.XmlRpc): the types and attributes the library uses.
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Linq;
 using System.Net;
+using System.Runtime.Serialization;
 using System.Threading;
 
 namespace CookComputing.XmlRpc
 {
+    /// <summary>A struct's members by name, enumerated in the order they arrived.</summary>
     [Serializable]
     public class XmlRpcStruct : Hashtable
     {
+        readonly ArrayList order = new ArrayList();
+
+        public XmlRpcStruct() { }
+        protected XmlRpcStruct(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context) { }
+
+        public override object this[object key]
+        {
+            get => base[key];
+            set
+            {
+                if (!ContainsKey(key)) order.Add(key);
+                base[key] = value;
+            }
+        }
+
+        public override void Add(object key, object value)
+        {
+            base.Add(key, value);
+            order.Add(key);
+        }
+
+        public override void Remove(object key)
+        {
+            base.Remove(key);
+            order.Remove(key);
+        }
+
+        public override void Clear()
+        {
+            base.Clear();
+            order.Clear();
+        }
+
+        public override ICollection Keys => ArrayList.ReadOnly(order);
+        public override ICollection Values => order.Cast<object>().Select(k => base[k]).ToList();
+
+        public override IDictionaryEnumerator GetEnumerator() =>
+            new Enumerator(order.Cast<object>().Select(k => new DictionaryEntry(k, base[k])).ToList().GetEnumerator());
+
+        class Enumerator : IDictionaryEnumerator
+        {
+            readonly IEnumerator<DictionaryEntry> inner;
+            public Enumerator(IEnumerator<DictionaryEntry> inner) { this.inner = inner; }
+            public DictionaryEntry Entry => inner.Current;
+            public object Key => inner.Current.Key;
+            public object Value => inner.Current.Value;
+            public object Current => inner.Current;
+            public bool MoveNext() => inner.MoveNext();
+            public void Reset() => inner.Reset();
+        }
     }
 
     public enum MappingAction { Ignore, Error }
@@ -61,6 +115,8 @@ namespace CookComputing.XmlRpc
         CookieContainer CookieContainer { get; }
     }
 
+    // Serializable: the proxy hands exceptions back through remoting messages, which copy them.
+    [Serializable]
     public class XmlRpcFaultException : Exception
     {
         public XmlRpcFaultException(int faultCode, string faultString)
@@ -69,18 +125,33 @@ namespace CookComputing.XmlRpc
             FaultCode = faultCode;
             FaultString = faultString;
         }
+        protected XmlRpcFaultException(SerializationInfo info, StreamingContext context) : base(info, context)
+        {
+            FaultCode = info.GetInt32("FaultCode");
+            FaultString = info.GetString("FaultString");
+        }
+        public override void GetObjectData(SerializationInfo info, StreamingContext context)
+        {
+            base.GetObjectData(info, context);
+            info.AddValue("FaultCode", FaultCode);
+            info.AddValue("FaultString", FaultString);
+        }
         public int FaultCode { get; }
         public string FaultString { get; }
     }
 
+    [Serializable]
     public class XmlRpcIllFormedXmlException : Exception
     {
         public XmlRpcIllFormedXmlException(string message, Exception inner = null) : base(message, inner) { }
+        protected XmlRpcIllFormedXmlException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
 
+    [Serializable]
     public class XmlRpcMappingSerializeException : Exception
     {
         public XmlRpcMappingSerializeException(string message) : base(message) { }
+        protected XmlRpcMappingSerializeException(SerializationInfo info, StreamingContext context) : base(info, context) { }
     }
 
     /// <summary>The call started by a Begin method; End waits for it and returns its result.</summary>

@@ -44,7 +44,7 @@ Namespace Entities
 
         ReadOnly Property [Date] As Date?
             Get
-                Return Nothing
+                Return New Date(Year, Month, Day)
             End Get
         End Property
     End Class

@@ -3,11 +3,11 @@ Imports CookComputing.XmlRpc
 Namespace XmlRpc
 
     ''' <summary>
-    ''' With Error mapping, Orientation and Age must not be Nothing. The Integer flags always
-    ''' serialize, as 0 when unset.
+    ''' With Ignore mapping, an Orientation or Age left as Nothing is not sent. The Integer flags
+    ''' always serialize, as 0 when unset.
     ''' </summary>
     <Serializable()> _
-    <XmlRpcMissingMapping(MappingAction.Error)> _
+    <XmlRpcMissingMapping(MappingAction.Ignore)> _
     Public Class SearchFilters
 
         ''' <summary>

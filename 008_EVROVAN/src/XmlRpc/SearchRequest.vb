@@ -6,13 +6,12 @@ Namespace XmlRpc
     ''' Request for offer of search
     ''' </summary>
     <Serializable()> _
-    <XmlRpcMissingMapping(MappingAction.Error)> _
+    <XmlRpcMissingMapping(MappingAction.Ignore)> _
     Public Class SearchRequest
 
         ''' <summary>
-        ''' MappingAction.Error on this class makes XML-RPC.NET reject any member left as Nothing.
-        ''' Every string, every nullable ID and Filters must therefore be set before the request is
-        ''' sent.
+        ''' MappingAction.Ignore on this class leaves any member set to Nothing out of the struct, so
+        ''' an unset string, nullable ID or Filters is not sent.
         ''' </summary>
         <XmlRpcMember("language_id")> _
         Public Property LanguageID As Integer

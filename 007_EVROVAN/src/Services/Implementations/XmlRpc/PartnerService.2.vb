@@ -191,7 +191,7 @@ Partial Public Class PartnerService
             ' queries and caches with 0, and GetColors(5) with 5.
             Dim paramColorParantId = If(idColorParent.HasValue, idColorParent.Value, 0)
 
-            color = ExecuteQuery(Of IEnumerable(Of Color))("GetColors", Function() SearchProxy.GetColors(Authentication, paramColorParantId), Authentication, paramColorParantId)
+            color = ExecuteQuery(Of IEnumerable(Of Color))("GetColors", Function() CType(SearchProxy.GetColors(Authentication, paramColorParantId)("colors"), XmlRpcStruct), Authentication, paramColorParantId)
 
         Catch ex As Exception
             ManageException(ex)

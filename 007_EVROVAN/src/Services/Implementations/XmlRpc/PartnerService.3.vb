@@ -169,7 +169,7 @@ Partial Public Class PartnerService
 
         Dim result As Media = Nothing
         Try
-            result = Me.ExecuteQuery(Of Media)("GetMediaData", Function() MediaDataProxy.GetMediaData(Authentication, mediaId, languageId, thumbnailSize), Authentication, mediaId, languageId, thumbnailSize)
+            result = Me.ExecuteQuery(Of Media)("GetMediaData", Function() MediaDataProxy.GetMediaData(Authentication, mediaId, EVROVAN.XmlRpc.SearchThumbnailSize.FromEntitySize(thumbnailSize), languageId), Authentication, mediaId, languageId, thumbnailSize)
         Catch ex As Exception
             ManageException(ex)
         End Try
@@ -236,7 +236,7 @@ Partial Public Class PartnerService
 
         Dim result As IEnumerable(Of Gallery) = Nothing
         Try
-            result = Me.ExecuteQuery(Of IEnumerable(Of Gallery))("GetMediaGalleries", Function() MediaDataProxy.GetMediaGalleries(Authentication, mediaId, languageId, thumbnailSize), Authentication, mediaId, languageId, thumbnailSize)
+            result = Me.ExecuteQuery(Of IEnumerable(Of Gallery))("GetMediaGalleries", Function() MediaDataProxy.GetMediaGalleries(Authentication, mediaId, languageId, EVROVAN.XmlRpc.SearchThumbnailSize.FromEntitySize(thumbnailSize)), Authentication, mediaId, languageId, thumbnailSize)
         Catch ex As Exception
             ManageException(ex)
         End Try

@@ -160,7 +160,7 @@ Namespace Services.Implementations.XmlRpc
                                                            sessionId,
                                                            pageNumber,
                                                            mediaPerPage,
-                                                           thumbnailSize,
+                                                           Global.EVROVAN.XmlRpc.SearchThumbnailSize.FromEntitySize(thumbnailSize),
                                                            galleryId,
                                                            detailLevel,
                                                            AddressOf GetUserGalleryMediasCallBack,

@@ -400,7 +400,7 @@ Namespace Services.Implementations.XmlRpc
                            "GetTags",
                            Function()
                                Return SearchProxy.GetTags(
-                                   Authentication, languageId, tagType)
+                                   Authentication, languageId, Entities.TagTypes.GetTypeString(tagType))
                            End Function,
                            Authentication, languageId, tagType)
             Catch e As Exception
