@@ -6,7 +6,7 @@ Namespace Services.Implementations
         Implements IUserSession
 
         Public Function IsLogged() As Boolean Implements IUserSession.IsLogged
-
+            Return Not String.IsNullOrEmpty(SessionId)
         End Function
 
         ''' <summary>

@@ -142,7 +142,7 @@ Namespace Services.Implementations.XmlRpc
                                                     "MediaPerPAge must be between 1 and 64")
 
             Try
-                Dim result = Me.GetResultFromCache(Of IEnumerable(Of Media))("GetUserGalleryMedias",
+                Dim result = Me.GetResultFromCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetUserGalleryMedias",
                                                                              Me.Authentication,
                                                                              sessionId,
                                                                              galleryId,
@@ -177,7 +177,8 @@ Namespace Services.Implementations.XmlRpc
                     Me.OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {.Error = Nothing,
                                                                                                .Result = True,
                                                                                                .SessionId = sessionId,
-                                                                                               .MediaList = result,
+                                                                                               .MediaList = result.Item1,
+                                                                                               .NumberOfResults = result.Item2,
                                                                                                .MediaPerPage = mediaPerPage,
                                                                                                .PageNumber = pageNumber,
                                                                                                .UserState = userState})
@@ -237,10 +238,11 @@ Namespace Services.Implementations.XmlRpc
                                     state.Item5,
                                     state.Item6)
 
-                ' The total count is cached but not carried in the event arguments.
+                ' The total count is cached and carried in the event arguments.
                 Me.OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {.Error = Nothing,
                                                                             .Result = True,
                                                                             .MediaList = mediaList,
+                                                                            .NumberOfResults = numberOfResult,
                                                                             .SessionId = state.Item1,
                                                                             .PageNumber = state.Item3,
                                                                             .MediaPerPage = state.Item4,

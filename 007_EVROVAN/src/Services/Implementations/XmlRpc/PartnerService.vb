@@ -182,7 +182,7 @@ Namespace Services.Implementations.XmlRpc
                 Dim categories = GetResultFromCache(Of IEnumerable(Of Entities.Category)) _
                                  (
                                      "GetRepresentativeCategories",
-                                     Authentication, languageId, idCategoryParent)
+                                     Authentication, languageId, If(idCategoryParent, 0))
 
                 ' A cache miss is recognised only by Nothing, so a cached Nothing value would also
                 ' cause a new request.

@@ -130,7 +130,18 @@ Namespace Services.Implementations.XmlRpc
                 .ForMember(Function(a) a.ContentTypeIllustration, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 2 And a.ContentType <> 15, 1, 0))) _
                 .ForMember(Function(a) a.ContentTypePhoto, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 1 And a.ContentType <> 15, 1, 0))) _
                 .ForMember(Function(a) a.ContentTypeVector, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 8 And a.ContentType <> 15, 1, 0))) _
-                .ForMember(Function(a) a.ContentTypeVideo, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 4 And a.ContentType <> 15, 1, 0)))
+                .ForMember(Function(a) a.ContentTypeVideo, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 4 And a.ContentType <> 15, 1, 0))) _
+                .ForMember(Function(a) a.Offensive, Sub(x) x.MapFrom(Function(a) If(a.Offensive, 1, 0))) _
+                .ForMember(Function(a) a.IsolatedContents, Sub(x) x.MapFrom(Function(a) If(a.IsolatedContents, 1, 0))) _
+                .ForMember(Function(a) a.PanoramicImages, Sub(x) x.MapFrom(Function(a) If(a.PanoramicImages, 1, 0))) _
+                .ForMember(Function(a) a.Orientation, Sub(x) x.MapFrom(Function(a) EVROVAN.XmlRpc.SearchOrientations.FromEntityOrientation(a.Orientation))) _
+                .ForMember(Function(a) a.LicenseL, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.L, 1, 0))) _
+                .ForMember(Function(a) a.LicenseXL, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.XL, 1, 0))) _
+                .ForMember(Function(a) a.LicenseXXL, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.XXL, 1, 0))) _
+                .ForMember(Function(a) a.LicenseVHD1080, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.VHD1080, 1, 0))) _
+                .ForMember(Function(a) a.LicenseVHD720, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.VHD720, 1, 0))) _
+                .ForMember(Function(a) a.LicenseX, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.X, 1, 0))) _
+                .ForMember(Function(a) a.LicenseE, Sub(x) x.MapFrom(Function(a) If(a.Licenses = Entities.SearchResultsLicense.E, 1, 0)))
 
             'Medias
             Mapper.CreateMap(Of XmlRpcStruct(), IEnumerable(Of Entities.Media))() _

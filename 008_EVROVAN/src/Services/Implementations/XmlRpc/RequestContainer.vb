@@ -21,6 +21,7 @@ Namespace Services.Implementations.XmlRpc
             ' Contract.Requires rejects a null or empty name with an ArgumentException.
             Contract.Requires(Of ArgumentException)(Not String.IsNullOrEmpty(name), "Name must be not null1")
 
+            Return New RequestContainer() With {.RequestName = name, .RequestData = args}
 
         End Function
 
