@@ -208,7 +208,6 @@ def media_data(m, lang, thumb_size, base, rest):
         out.update({'creation_date': '%d-%d-%s' % (stamp.year, stamp.month, stamp.strftime('%d %H:%M:%S')),
                     'country_id': country[0], 'country_name': country[lang], 'width': m['width'],
                     'height': m['height'], 'has_releases': m['has_releases']})
-        del out['cat1_hierarchy'], out['cat2_hierarchy']
     else:
         out['creation_date'] = stamp.strftime('%Y-%m-%d %H:%M:%S')
     return out

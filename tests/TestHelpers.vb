@@ -3,13 +3,13 @@ Imports System.IO
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Starts the stand-in Telrolin server (stubs/telrolin_server.py) on the port the tests'
-''' App.config names, and stops it when the tests end.
+''' Starts the stand-in Telrolin server (stubs/telrolin_server.py) on a free loopback port, points
+''' the library's settings at it, and stops it when the tests end.
 ''' </summary>
 Public Class StandInServer
     Implements IDisposable
 
-    Public Const Port As Integer = 18765
+    Public Shared ReadOnly Port As Integer = FreePort()
     Public Const ApiKey As String = "PARTNER-KEY-0001"
     Private ReadOnly _Process As Process
 
@@ -34,6 +34,14 @@ Public Class StandInServer
         Next
         Throw New InvalidOperationException("The stand-in server did not start.")
     End Sub
+
+    Private Shared Function FreePort() As Integer
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim free = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Return free
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not _Process.HasExited Then _Process.Kill()

@@ -220,7 +220,21 @@ Namespace Services.Implementations.Rest
         Public Event GetMediaGalleriesCompleted As Services.Interfaces.IPartnerService.GetMediaGalleriesCompletedEventHandler Implements Services.Interfaces.IPartnerService.GetMediaGalleriesCompleted
 
         Public Sub GetMediaGalleriesAsync(ByVal mediaId As Integer, ByVal languageId As Integer, ByVal thumbnailSize As SearchThumbnailSize, ByVal userState As Object) Implements Services.Interfaces.IPartnerService.GetMediaGalleriesAsync
-            Throw New NotSupportedException()
+            Dim requestUrl = EVROVAN.Utilities.RequestUrlHelper.GetMediaGalleriesUrl(mediaId, languageId, thumbnailSize)
+            Try
+                Dim cachedGalleries = GetResultFromCache(Of IEnumerable(Of Gallery))("GetMediaGalleries", requestUrl, Nothing)
+
+                If (cachedGalleries Is Nothing) Then
+                    _Requester.GetResponseAsync(requestUrl, AddressOf GetMediaGalleriesAsyncCallback, New Tuple(Of Integer, Integer, SearchThumbnailSize, Object)(mediaId, languageId, thumbnailSize, userState), "GET", Nothing)
+                    Exit Sub
+                End If
+
+                OnGetMediaGalleriesCompleted(New GetMediaGalleriesCompletedEventArgs() With {.Error = Nothing, .Result = True, .Galleries = cachedGalleries, _
+                                                                                             .UserState = userState, .MediaId = mediaId, .LanguageId = languageId, .ThumbnailSize = thumbnailSize})
+            Catch ex As System.Net.WebException
+                OnGetMediaGalleriesCompleted(New GetMediaGalleriesCompletedEventArgs() With {.Error = CreateErrorFromWebException(ex), .Result = False, .Galleries = Nothing, _
+                                                                                             .UserState = userState, .MediaId = mediaId, .LanguageId = languageId, .ThumbnailSize = thumbnailSize})
+            End Try
         End Sub
 
         Private Sub GetMediaGalleriesAsyncCallback(ByVal responseString As String, _
