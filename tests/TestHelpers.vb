@@ -58,6 +58,14 @@ Public Class Completion(Of T)
         _Done.Set()
     End Sub
 
+    ''' <summary>A Completion hooked to the named Completed event of the service.</summary>
+    Public Shared Function [On](ByVal service As Object, ByVal eventName As String) As Completion(Of T)
+        Dim completion As New Completion(Of T)
+        Dim info = service.GetType().GetEvent(eventName)
+        info.AddEventHandler(service, [Delegate].CreateDelegate(info.EventHandlerType, completion, "Handler"))
+        Return completion
+    End Function
+
     Public Function Wait() As T
         If Not _Done.WaitOne(15000) Then Throw New TimeoutException("No Completed event was raised.")
         Return _Args

@@ -15,10 +15,7 @@ Public Class PartnerServiceTests
 
     ''' <summary>Hooks a Completion to the named event of the service and returns it.</summary>
     Private Function Completed(Of T)(ByVal eventName As String) As Completion(Of T)
-        Dim completion As New Completion(Of T)
-        Dim info = GetType(PartnerService).GetEvent(eventName)
-        info.AddEventHandler(_Service, [Delegate].CreateDelegate(info.EventHandlerType, completion, "Handler"))
-        Return completion
+        Return Completion(Of T).On(_Service, eventName)
     End Function
 
     Private Function Login(Optional ByVal user As String = "jdoe", Optional ByVal password As String = "secret") As LoginUserCompletedEventArgs
@@ -45,10 +42,10 @@ Public Class PartnerServiceTests
     <Fact>
     Public Sub AWrongKeyIsReportedAsError11()
         Dim service As New PartnerService("WRONG-KEY")
-        Dim completion As New Completion(Of TestCompletedEventArgs)
-        AddHandler service.TestCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of TestCompletedEventArgs)
+        AddHandler service.TestCompleted, AddressOf done.Handler
         service.TestAsync(Nothing)
-        Dim e = completion.Wait()
+        Dim e = done.Wait()
         Assert.False(e.Result)
         Assert.Equal("11", e.Error.Code)
         Assert.Equal("Invalid API Key", e.Error.Message)
@@ -240,11 +237,11 @@ Public Class PartnerServiceTests
         Dim cache As New CountingCache()
         Dim service As New PartnerService(StandInServer.ApiKey, cache)
         For attempt = 1 To 2
-            Dim completion As New Completion(Of GetMediaDataCompletedEventArgs)
-            AddHandler service.GetMediaDataCompleted, AddressOf completion.Handler
+            Dim done As New Completion(Of GetMediaDataCompletedEventArgs)
+            AddHandler service.GetMediaDataCompleted, AddressOf done.Handler
             service.GetMediaDataAsync(1001, Languages.EnglishUS, SearchThumbnailSize.Size110, Nothing)
-            Assert.Equal("Happy dog on the beach", completion.Wait().Media.Name)
-            RemoveHandler service.GetMediaDataCompleted, AddressOf completion.Handler
+            Assert.Equal("Happy dog on the beach", done.Wait().Media.Name)
+            RemoveHandler service.GetMediaDataCompleted, AddressOf done.Handler
         Next
         Assert.Equal(1, cache.Hits)
     End Sub

@@ -25,10 +25,10 @@ Public Class PartnerServiceTests
         Assert.Equal("11", Fault(Sub() Call New PartnerService("WRONG-KEY").Test()))
 
         Dim badKey As New PartnerService("WRONG-KEY")
-        Dim completion As New Completion(Of TestCompletedEventArgs)
-        AddHandler badKey.TestCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of TestCompletedEventArgs)
+        AddHandler badKey.TestCompleted, AddressOf done.Handler
         badKey.TestAsync("state")
-        Dim e = completion.Wait()
+        Dim e = done.Wait()
         Assert.False(e.Result)
         Assert.Equal("11", e.Error.Code)
         Assert.Contains("Invalid API Key", e.Error.Message)
@@ -41,10 +41,10 @@ Public Class PartnerServiceTests
         Assert.Equal(20, data.NumberOfMedia)
         Assert.Equal({"English", "Français"}, data.Languages.Select(Function(l) l.Name).OrderBy(Function(n) n))
 
-        Dim completion As New Completion(Of GetDataCompletedEventArgs)
-        AddHandler _Service.GetDataCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetDataCompletedEventArgs)
+        AddHandler _Service.GetDataCompleted, AddressOf done.Handler
         _Service.GetDataAsync(Nothing)
-        Assert.Equal(20, completion.Wait().TelrolinData.NumberOfMedia)
+        Assert.Equal(20, done.Wait().TelrolinData.NumberOfMedia)
     End Sub
 
     <Fact>
@@ -54,10 +54,10 @@ Public Class PartnerServiceTests
         Assert.Equal(3, roots.Single(Function(c) c.Name = "Animals").NumberOfSubCategory)
         Assert.Equal({"Dogs", "Cats", "Birds"}, _Service.GetRepresentativeCategories(Languages.EnglishUS, 1).Select(Function(c) c.Name))
 
-        Dim completion As New Completion(Of GetConceptualCategoriesCompletedEventArgs)
-        AddHandler _Service.GetConceptualCategoriesCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetConceptualCategoriesCompletedEventArgs)
+        AddHandler _Service.GetConceptualCategoriesCompleted, AddressOf done.Handler
         _Service.GetConceptualCategoriesAsync(Languages.French, 102, Nothing)
-        Assert.Equal({"Voyage"}, completion.Wait().Categories.Select(Function(c) c.Name))
+        Assert.Equal({"Voyage"}, done.Wait().Categories.Select(Function(c) c.Name))
 
         Assert.Throws(Of ArgumentException)(Sub() _Service.GetRepresentativeCategories(0))
         Assert.Equal("2001", Fault(Sub() _Service.GetConceptualCategories(9)))
@@ -67,10 +67,10 @@ Public Class PartnerServiceTests
     Public Sub TagsOfEachTypeByPopularity()
         Assert.Equal({"dog", "cat", "sea", "mountain", "party"}, _Service.GetTags(Languages.EnglishUS, TagType.Used).Select(Function(t) t.Name))
 
-        Dim completion As New Completion(Of GetTagsCompletedEventArgs)
-        AddHandler _Service.GetTagsCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetTagsCompletedEventArgs)
+        AddHandler _Service.GetTagsCompleted, AddressOf done.Handler
         _Service.GetTagsAsync(Languages.French, TagType.Searched, Nothing)
-        Assert.Equal({"plage", "paris", "coucher de soleil"}, completion.Wait().Tags.Select(Function(t) t.Name))
+        Assert.Equal({"plage", "paris", "coucher de soleil"}, done.Wait().Tags.Select(Function(t) t.Name))
     End Sub
 
     <Fact>
@@ -83,12 +83,18 @@ Public Class PartnerServiceTests
         Assert.EndsWith("/thumbs/1002_110.png", zen.Thumbnail.Url)
 
         Assert.Equal({"red", "green", "blue", "white"}, _Service.GetColors().Select(Function(c) c.Name))
-        Dim completion As New Completion(Of GetColorsCompletedEventArgs)
-        AddHandler _Service.GetColorsCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetColorsCompletedEventArgs)
+        AddHandler _Service.GetColorsCompleted, AddressOf done.Handler
         _Service.GetColorsAsync(1, Nothing)
-        Assert.Equal({"dark red", "pink"}, completion.Wait().Colors.Select(Function(c) c.Name))
+        Assert.Equal({"dark red", "pink"}, done.Wait().Colors.Select(Function(c) c.Name))
 
         Assert.Contains("Allemagne", _Service.GetCountries(Languages.French).Select(Function(c) c.Name))
+        Dim countries = Completion(Of GetCountriesCompletedEventArgs).On(_Service, "GetCountriesCompleted")
+        _Service.GetCountriesAsync(Languages.EnglishUS, Nothing)
+        Assert.Contains("Germany", countries.Wait().Countries.Select(Function(c) c.Name))
+        Dim frenchGalleries = Completion(Of GetGalleriesCompletedEventArgs).On(_Service, "GetGalleriesCompleted")
+        _Service.GetGalleriesAsync(Languages.French, Nothing)
+        Assert.Contains("Voyages", frenchGalleries.Wait().Galleries.Select(Function(g) g.Name))
     End Sub
 
     <Fact>
@@ -111,10 +117,10 @@ Public Class PartnerServiceTests
         Dim recent As New SearchRequest() With {.RepresentativeCategoryId = 1, .Filters = New SearchFilters() With {.Age = SearchResultsAge.OneMonth}}
         Assert.Equal({1001, 1002, 1003, 1019}, _Service.GetSearchResults(recent, total).Select(Function(m) m.Id).OrderBy(Function(i) i))
 
-        Dim completion As New Completion(Of GetSearchResultsCompletedEventArgs)
-        AddHandler _Service.GetSearchResultsCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetSearchResultsCompletedEventArgs)
+        AddHandler _Service.GetSearchResultsCompleted, AddressOf done.Handler
         _Service.GetSearchResultsAsync(New SearchRequest() With {.ColorName = "pink"}, Nothing)
-        Dim e = completion.Wait()
+        Dim e = done.Wait()
         Assert.Equal(3, e.NumberOfResults)
         Assert.Equal(3, e.MediaList.Count())
     End Sub
@@ -132,26 +138,33 @@ Public Class PartnerServiceTests
         Assert.Equal(Date.Today.AddDays(-3), media.CreationDate.Value.Date)
         Assert.Equal("101", Fault(Sub() _Service.GetMediaData(99, Languages.French, SearchThumbnailSize.Size30)))
 
-        Dim completion As New Completion(Of GetMediaDataCompletedEventArgs)
-        AddHandler _Service.GetMediaDataCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetMediaDataCompletedEventArgs)
+        AddHandler _Service.GetMediaDataCompleted, AddressOf done.Handler
         _Service.GetMediaDataAsync(1002, Languages.EnglishUS, SearchThumbnailSize.Size30, Nothing)
-        Assert.EndsWith("/thumbs/1002_30.png", completion.Wait().Media.Thumbnail.Url)
+        Assert.EndsWith("/thumbs/1002_30.png", done.Wait().Media.Thumbnail.Url)
     End Sub
 
     <Fact>
     Public Sub MediaGalleriesAndComps()
         Assert.Equal({"Animal friends", "Summer"}, _Service.GetMediaGalleries(1001, Languages.EnglishUS, SearchThumbnailSize.Size110).Select(Function(g) g.Name))
 
+        Dim mediaGalleries = Completion(Of GetMediaGalleriesCompletedEventArgs).On(_Service, "GetMediaGalleriesCompleted")
+        _Service.GetMediaGalleriesAsync(1002, Languages.EnglishUS, SearchThumbnailSize.Size110, Nothing)
+        Assert.Equal({"Animal friends", "Zen"}, mediaGalleries.Wait().Galleries.Select(Function(g) g.Name))
+
         Dim comp = _Service.GetMediaComp(1003)
+        Dim compAsync = Completion(Of GetMediaCompCompletedEventArgs).On(_Service, "GetMediaCompCompleted")
+        _Service.GetMediaCompAsync(1003, Nothing)
+        Assert.Equal(comp.Url, compAsync.Wait().Image.Url)
         Assert.EndsWith("/comps/1003.png", comp.Url)
         Assert.Equal({500, 166}, {comp.Width, comp.Height})
         Assert.Equal({&H89, &H50, &H4E, &H47}, _Service.GetMediaCompFromMediaUrl(comp.Url).Take(4).Select(Function(b) CInt(b)))
         Assert.Equal("101", Fault(Sub() _Service.GetMediaCompFromMediaUrl(comp.Url.Replace("1003", "99"))))
 
-        Dim completion As New Completion(Of GetMediaCompFromMediaUrlCompletedEventArgs)
-        AddHandler _Service.GetMediaCompFromMediaUrlCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetMediaCompFromMediaUrlCompletedEventArgs)
+        AddHandler _Service.GetMediaCompFromMediaUrlCompleted, AddressOf done.Handler
         _Service.GetMediaCompFromMediaUrlAsync(comp.Url.Replace("1003", "99"), Nothing)
-        Dim e = completion.Wait()
+        Dim e = done.Wait()
         Assert.False(e.Result)
         Assert.Equal("101", e.Error.Code)
         Assert.Equal("Invalid Media ID", e.Error.Message)
@@ -171,12 +184,20 @@ Public Class PartnerServiceTests
         Assert.True(_Service.LogoutUser(sessionId))
         Assert.Equal("21", Fault(Sub() _Service.GetUserStats(sessionId)))
 
-        Dim completion As New Completion(Of LoginUserCompletedEventArgs)
-        AddHandler _Service.LoginUserCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of LoginUserCompletedEventArgs)
+        AddHandler _Service.LoginUserCompleted, AddressOf done.Handler
         _Service.LoginUserAsync("msmith", "p4ss", Nothing)
-        Dim session As New Session() With {.SessionId = completion.Wait().SessionId}
+        Dim session As New Session() With {.SessionId = done.Wait().SessionId}
         Assert.True(session.IsLogged())
-        Assert.Equal(7002, _Service.GetUserData(session.SessionId).Id)
+        Dim data = Completion(Of GetUserDataCompletedEventArgs).On(_Service, "GetUserDataCompleted")
+        _Service.GetUserDataAsync(session.SessionId, Nothing)
+        Assert.Equal(7002, data.Wait().UserData.Id)
+        Dim userStats = Completion(Of GetUserStatsCompletedEventArgs).On(_Service, "GetUserStatsCompleted")
+        _Service.GetUserStatsAsync(session.SessionId, Nothing)
+        Assert.Equal(88, userStats.Wait().UserStats.RankingRelative)
+        Dim logout = Completion(Of LogoutUserCompletedEventArgs).On(_Service, "LogoutUserCompleted")
+        _Service.LogoutUserAsync(session.SessionId, Nothing)
+        Assert.True(logout.Wait().Result)
         Assert.False(New Session().IsLogged())
     End Sub
 
@@ -194,10 +215,10 @@ Public Class PartnerServiceTests
         Assert.Null(years.MemberViewedPhotos)
         Assert.Equal(17.0, years.MemberEarnedCredits.Details.Sum(Function(d) d.Value))
 
-        Dim completion As New Completion(Of GetUserAdvancedStatsCompletedEventArgs)
-        AddHandler _Service.GetUserAdvancedStatsCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetUserAdvancedStatsCompletedEventArgs)
+        AddHandler _Service.GetUserAdvancedStatsCompleted, AddressOf done.Handler
         _Service.GetUserAdvancedStatsAsync(sessionId, UserStatsType.MemberBoughtPhotos, UserStatsTimeRange.Month, UserStatsDatePeriod.All, Nothing)
-        Assert.Equal(3.0, completion.Wait().UserStats.MemberBoughtPhotos.Details.Sum(Function(d) d.Value))
+        Assert.Equal(3.0, done.Wait().UserStats.MemberBoughtPhotos.Details.Sum(Function(d) d.Value))
     End Sub
 
     <Fact>
@@ -216,16 +237,53 @@ Public Class PartnerServiceTests
         Assert.Equal(2, count)
         Assert.Equal(2, _Service.GetUserGalleries(sessionId).Single(Function(g) g.Id = galleryId).NumberOfImages)
 
-        Dim completion As New Completion(Of GetUserGalleryMediasCompletedEventArgs)
-        AddHandler _Service.GetUserGalleryMediasCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetUserGalleryMediasCompletedEventArgs)
+        AddHandler _Service.GetUserGalleryMediasCompleted, AddressOf done.Handler
         _Service.GetUserGalleryMediasAsync(sessionId, galleryId, Nothing, 2, 1, SearchThumbnailSize.Size400)
-        Dim e = completion.Wait()
+        Dim e = done.Wait()
         Assert.Equal(2, e.NumberOfResults)
         Assert.EndsWith("/thumbs/1005_400.png", e.MediaList.Single().Thumbnail.Url)
 
         Assert.True(_Service.DeleteUserGallery(sessionId, galleryId))
         Assert.DoesNotContain(galleryId, _Service.GetUserGalleries(sessionId).Select(Function(g) g.Id))
         Assert.Equal("2401", Fault(Sub() _Service.AddToUserGallery(sessionId, 1001, galleryId)))
+    End Sub
+
+    <Fact>
+    Public Sub UserGalleriesChangeThroughTheAsyncForms()
+        Dim sessionId = _Service.LoginUser("jdoe", "secret")
+        Dim created = Completion(Of CreateUserGalleryCompletedEventArgs).On(_Service, "CreateUserGalleryCompleted")
+        _Service.CreateUserGalleryAsync(sessionId, "Async", Nothing)
+        Dim galleryId = created.Wait().GalleryId
+        For Each mediaId In {1006, 1007}
+            Dim added = Completion(Of AddToUserGalleryCompletedEventArgs).On(_Service, "AddToUserGalleryCompleted")
+            _Service.AddToUserGalleryAsync(sessionId, mediaId, galleryId, Nothing)
+            Assert.True(added.Wait().Result)
+        Next
+        Dim up = Completion(Of MoveUpMediaInUserGalleryCompletedEventArgs).On(_Service, "MoveUpMediaInUserGalleryCompleted")
+        _Service.MoveUpMediaInUserGalleryAsync(sessionId, 1007, galleryId, Nothing)
+        Assert.True(up.Wait().Result)
+        Dim down = Completion(Of MoveDownMediaInUserGalleryCompletedEventArgs).On(_Service, "MoveDownMediaInUserGalleryCompleted")
+        _Service.MoveDownMediaInUserGalleryAsync(sessionId, 1007, galleryId, Nothing)
+        Assert.True(down.Wait().Result)
+        Dim top = Completion(Of MoveMediaToTopInUserGalleryCompletedEventArgs).On(_Service, "MoveMediaToTopInUserGalleryCompleted")
+        _Service.MoveMediaToTopInUserGalleryAsync(sessionId, 1007, galleryId, Nothing)
+        Assert.True(top.Wait().Result)
+        Dim count As Integer
+        Assert.Equal({1007, 1006}, _Service.GetUserGalleryMedias(sessionId, galleryId, count).Select(Function(m) m.Id))
+
+        Dim removed = Completion(Of RemoveFromUserGalleryCompletedEventArgs).On(_Service, "RemoveFromUserGalleryCompleted")
+        _Service.RemoveFromUserGalleryAsync(sessionId, 1006, galleryId, Nothing)
+        Assert.True(removed.Wait().Result)
+        Dim galleries = Completion(Of GetUserGalleriesCompletedEventArgs).On(_Service, "GetUserGalleriesCompleted")
+        _Service.GetUserGalleriesAsync(sessionId, Nothing)
+        Assert.Equal(1, galleries.Wait().Galleries.Single(Function(g) g.Id = galleryId).NumberOfImages)
+        Dim deleted = Completion(Of DeleteUserGalleryCompletedEventArgs).On(_Service, "DeleteUserGalleryCompleted")
+        _Service.DeleteUserGalleryAsync(sessionId, galleryId, Nothing)
+        Assert.True(deleted.Wait().Result)
+        Dim gone = Completion(Of DeleteUserGalleryCompletedEventArgs).On(_Service, "DeleteUserGalleryCompleted")
+        _Service.DeleteUserGalleryAsync(sessionId, galleryId, Nothing)
+        Assert.Equal("2401", gone.Wait().Error.Code)
     End Sub
 
     <Fact>
@@ -240,10 +298,10 @@ Public Class PartnerServiceTests
         Dim sessionId = service.LoginUser("jdoe", "secret")
         Dim count As Integer
         service.GetUserGalleryMedias(sessionId, "u7001-1", count)
-        Dim completion As New Completion(Of GetUserGalleryMediasCompletedEventArgs)
-        AddHandler service.GetUserGalleryMediasCompleted, AddressOf completion.Handler
+        Dim done As New Completion(Of GetUserGalleryMediasCompletedEventArgs)
+        AddHandler service.GetUserGalleryMediasCompleted, AddressOf done.Handler
         service.GetUserGalleryMediasAsync(sessionId, "u7001-1", Nothing)
-        Assert.Equal(3, completion.Wait().NumberOfResults)
+        Assert.Equal(3, done.Wait().NumberOfResults)
         Assert.Equal(2, cache.Hits)
 
         Dim categories As New Completion(Of GetRepresentativeCategoriesCompletedEventArgs)
