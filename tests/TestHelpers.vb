@@ -1,6 +1,7 @@
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Net.Sockets
+Imports Xunit
 
 ''' <summary>
 ''' Starts the stand-in Telrolin server (stubs/telrolin_server.py) on a free loopback port, points
@@ -46,6 +47,12 @@ Public Class StandInServer
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not _Process.HasExited Then _Process.Kill()
     End Sub
+End Class
+
+''' <summary>The tests of an assembly share one stand-in server.</summary>
+<CollectionDefinition("server")>
+Public Class ServerCollection
+    Implements ICollectionFixture(Of StandInServer)
 End Class
 
 ''' <summary>Waits for one Completed event and keeps its arguments.</summary>

@@ -1,5 +1,4 @@
 Imports EVROVAN.Entities
-Imports EVROVAN.Services
 Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.Services.Implementations.Rest
 
@@ -8,21 +7,6 @@ Imports EVROVAN.Services.Implementations.Rest
 ''' event and prints what came back.
 ''' </summary>
 Module Program
-    ''' <summary>The caller's cache: a dictionary in memory.</summary>
-    Private Class MemoryCache
-        Implements ICacheAdapter
-        Private ReadOnly _Items As New Concurrent.ConcurrentDictionary(Of String, Object)
-
-        Public Function GetData(Of T)(key As String) As T Implements ICacheAdapter.GetData
-            Dim value As Object = Nothing
-            Return If(_Items.TryGetValue(key, value), CType(value, T), Nothing)
-        End Function
-
-        Public Sub SetData(Of T)(key As String, value As T) Implements ICacheAdapter.SetData
-            _Items(key) = value
-        End Sub
-    End Class
-
     Private ReadOnly Done As New Threading.AutoResetEvent(False)
 
     ''' <summary>Prints one result line (or the error) and lets the next call start.</summary>

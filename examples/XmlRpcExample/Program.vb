@@ -1,26 +1,10 @@
 Imports EVROVAN.Entities
-Imports EVROVAN.Services
 Imports EVROVAN.Services.Implementations.XmlRpc
 
 ''' <summary>
 ''' Calls each job of the XML-RPC edition once against the stand-in server and prints the result.
 ''' </summary>
 Module Program
-    ''' <summary>The caller's cache: a dictionary in memory.</summary>
-    Private Class MemoryCache
-        Implements ICacheAdapter
-        Private ReadOnly _Items As New Concurrent.ConcurrentDictionary(Of String, Object)
-
-        Public Function GetData(Of T)(key As String) As T Implements ICacheAdapter.GetData
-            Dim value As Object = Nothing
-            Return If(_Items.TryGetValue(key, value), CType(value, T), Nothing)
-        End Function
-
-        Public Sub SetData(Of T)(key As String, value As T) Implements ICacheAdapter.SetData
-            _Items(key) = value
-        End Sub
-    End Class
-
     Sub Main()
         Dim service As New PartnerService("PARTNER-KEY-0001", New MemoryCache())
         Console.WriteLine("Test: {0}", service.Test())

@@ -3,11 +3,6 @@ Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.Services.Implementations.Rest
 Imports Xunit
 
-<CollectionDefinition("server")>
-Public Class ServerCollection
-    Implements ICollectionFixture(Of StandInServer)
-End Class
-
 ''' <summary>Each job of the REST PartnerService against the stand-in server.</summary>
 <Collection("server")>
 Public Class PartnerServiceTests

@@ -5,11 +5,6 @@ Imports EVROVAN.Services.Implementations
 Imports EVROVAN.Services.Implementations.XmlRpc
 Imports Xunit
 
-<CollectionDefinition("server")>
-Public Class ServerCollection
-    Implements ICollectionFixture(Of StandInServer)
-End Class
-
 ''' <summary>Each job of the XML-RPC PartnerService against the stand-in server.</summary>
 <Collection("server")>
 Public Class PartnerServiceTests
