@@ -12,6 +12,7 @@ galleries and their order live in memory until the process ends.
 import argparse
 import base64
 import datetime
+import itertools
 import json
 import os
 import threading
@@ -26,6 +27,7 @@ DATA = json.load(open(os.path.join(HERE, 'telrolin_data.json'), encoding='utf-8'
 TODAY = datetime.date.today()
 LOCK = threading.Lock()
 SESSIONS = {}  # session id -> user
+GALLERY_NUMBERS = itertools.count(100)
 MEDIA = {m['id']: m for m in DATA['media']}
 GALLERIES = {g['id']: g for g in DATA['galleries']}
 USERS = DATA['users']
@@ -265,7 +267,7 @@ def search(params, flt, base, rest, columns=None):
         data = media_data(m, lang, thumb_size, base, rest)
         if columns:
             data = {k: v for k, v in data.items() if k in columns or k == 'id'
-                    or any(k.startswith(c + '_') for c in columns if c.startswith('thumbnail'))}
+                    or (k == 'licenses_details' and 'licenses' in columns)}
         result['media%d' % m['id']] = data
     return result
 
@@ -336,8 +338,7 @@ def create_gallery(user, name):
     if not name or not name.strip():
         raise ApiError('2301')
     with LOCK:
-        user['next_gallery'] = user.get('next_gallery', len(user['galleries'])) + 1
-        gid = 'u%d-%d' % (user['id'], user['next_gallery'] + 100)
+        gid = 'u%d-%d' % (user['id'], next(GALLERY_NUMBERS))
         user['galleries'].append({'id': gid, 'name': name, 'media': []})
     return gid
 
