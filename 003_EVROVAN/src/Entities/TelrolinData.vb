@@ -30,7 +30,7 @@ Public Class TelrolinData
     ''' </summary>
     Public Property Languages As IEnumerable(Of Language)
         Get
-            ' Returns Nothing until the Friend setter has run.
+            ' Returns the empty list the constructor makes until the Friend setter has run.
             Return _Languages
         End Get
         Friend Set(value As IEnumerable(Of Language))

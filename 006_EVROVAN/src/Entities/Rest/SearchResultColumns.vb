@@ -71,7 +71,7 @@ Public NotInheritable Class SearchResultColumns
       columnList.Add(MediaTypeId)
     End If
 
-    ' NB_DOWNLOADS and NB_VIEWS add column names here; SearchResultsOrder has the same texts as
+    ' NumberDownloads and NumberViews add column names here; SearchResultsOrder has the same texts as
     ' sort keys.
     If (order And SearchResultsColumns.NumberDownloads) > 0 Then
       columnList.Add(NbDownloads)
@@ -81,8 +81,8 @@ Public NotInheritable Class SearchResultColumns
       columnList.Add(NbViews)
     End If
 
-    ' The entity names CATEGORY and CATEGORY_HIERARCHY map to the cat1 columns, while CAT2 keeps
-    ' its number.
+    ' The entity names RepresentiveCategory and RepresentiveCategoryHierarchy map to the cat1
+    ' columns, and ConceptualCategory to cat2.
     If (order And SearchResultsColumns.RepresentiveCategory) > 0 Then
       columnList.Add(Cat1)
     End If
@@ -294,7 +294,7 @@ Public NotInheritable Class SearchResultColumns
   End Property
 
   ''' <summary>
-  ''' Filled by the CATEGORY flag, not by a flag named CAT1.
+  ''' Filled by the RepresentiveCategory flag, not by a flag named CAT1.
   ''' </summary>
   Public Shared ReadOnly Property Cat1 As String
     Get

@@ -388,8 +388,8 @@ Namespace Services.Implementations.XmlRpc
             tagType As Entities.TagType) As IEnumerable(Of Entities.Tag) _
             Implements IPartnerService.GetTags
 
-            ' No check is made on tagType; it is passed both to the service and as part of the key
-            ' arguments.
+            ' No check is made on tagType; its type string is passed to the service and the value is
+            ' part of the key arguments.
             Contract.Requires(Of ArgumentException)(languageId > 0, "Language Id must be grater then zero!")
 
             Dim tags As IEnumerable(Of Entities.Tag) = Nothing

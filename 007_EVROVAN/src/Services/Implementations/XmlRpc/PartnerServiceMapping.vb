@@ -50,7 +50,7 @@ Namespace Services.Implementations.XmlRpc
                  .ForMember(Function(a) a.Type, Sub(x) x.ResolveUsing(Function(a)
                                                                           ' The state is compared as text after ToString, so a
                                                                           ' numeric 0 and the string "0" both match. A missing
-                                                                          ' key or any other value gives Undefined.
+                                                                          ' key or any other value gives Unknown.
                                                                           If (a.ContainsKey("state")) Then
                                                                               Dim state As String = a("state").ToString()
                                                                               If (state = "0") Then
