@@ -10,13 +10,9 @@ using System.Threading;
 namespace CookComputing.XmlRpc
 {
     /// <summary>A struct's members by name, enumerated in the order they arrived.</summary>
-    [Serializable]
     public class XmlRpcStruct : Hashtable
     {
         readonly ArrayList order = new ArrayList();
-
-        public XmlRpcStruct() { }
-        protected XmlRpcStruct(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context) { }
 
         public override object this[object key]
         {
