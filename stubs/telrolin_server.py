@@ -462,7 +462,7 @@ class Dispatcher(SimpleXMLRPCDispatcher):
 # ----------------------------------------------------------------------------------------------
 # REST: the API key as the HTTP Basic user name, session_token in the query or form body.
 
-def rest_call(path, q, user_of, base):
+def rest_call(path, q, base):
     group_method = path[len('/Rest/1/'):]
     lang = q.get('language_id')
     gsize = lambda: size(q.get('thumbnail_size') or 400, (110, 160, 400))
@@ -512,7 +512,7 @@ def rest_call(path, q, user_of, base):
                 for i, mid in DATA['home_images']]
     if group_method == 'user/loginUser':
         return {'session_token': login(q.get('login'), q.get('pass'))}
-    user = user_of(q.get('session_token'))
+    user = session(q.get('session_token'))
     gid = q.get('id')
     if group_method == 'user/getUserData':
         return user_data(user)
@@ -586,7 +586,7 @@ class Handler(BaseHTTPRequestHandler):
             auth = self.headers.get('Authorization') or ''
             key = base64.b64decode(auth[6:]).decode('utf-8').split(':')[0] if auth.startswith('Basic ') else None
             check_key(key)
-            reply, status = rest_call(url.path, q, session, self.base()), 200
+            reply, status = rest_call(url.path, q, self.base()), 200
         except ApiError as e:
             reply, status = {'code': e.code}, 401 if e.code in ('10', '11', '020', '021', '4002') else 400
         body = json.dumps(reply, ensure_ascii=False, separators=(',', ':')).encode('utf-8')

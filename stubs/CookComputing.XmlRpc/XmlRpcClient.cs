@@ -167,7 +167,8 @@ namespace CookComputing.XmlRpc
         // The parsed value as the interface method declares it.
         public static object Convert(object value, Type type)
         {
-            if (type == typeof(void) || value == null || type.IsInstanceOfType(value)) return type == typeof(void) ? null : value;
+            if (type == typeof(void)) return null;
+            if (value == null || type.IsInstanceOfType(value)) return value;
             if (type.IsArray && value is object[] items)
             {
                 var element = type.GetElementType();

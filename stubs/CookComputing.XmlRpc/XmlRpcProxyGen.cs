@@ -61,7 +61,6 @@ namespace CookComputing.XmlRpc
                 case "get_Url": return url;
                 case "set_Url": url = (string)args[0]; return null;
                 case "get_CookieContainer": return cookies;
-                case "GetType": return type;
                 case "ToString": return type.FullName;
                 case "GetHashCode": return GetHashCode();
                 case "Equals": return ReferenceEquals(args[0], GetTransparentProxy());
