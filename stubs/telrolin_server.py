@@ -469,8 +469,8 @@ def rest_call(path, q, base):
     if group_method == 'main/test':
         return {'test': 'SUCCESS'}
     if group_method == 'main/getData':
-        return {'nb_media': len(MEDIA), 'languages': {'languages': {
-            'lang%d' % l[0]: {'id': l[0], 'name': l[1]} for l in DATA['languages']}}}
+        return {'nb_media': len(MEDIA), 'languages': {
+            'lang%d' % l[0]: {'id': l[0], 'name': l[1]} for l in DATA['languages']}}
     if group_method in ('search/getCategories1', 'search/getCategories2'):
         return categories('categories' + group_method[-1], lang, q.get('id'))
     if group_method == 'search/getTags':

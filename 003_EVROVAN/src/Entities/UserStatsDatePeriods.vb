@@ -9,12 +9,13 @@ Namespace Entities
         End Sub
 
         ''' <summary>
-        ''' Maps only the seven listed periods to codes. A null period matches no Case, because
-        ''' comparing Nothing gives no match, so it throws like any unlisted value. All ("MAX") is
-        ''' never returned here.
+        ''' Maps All and the seven listed periods to codes. A null period matches no Case, because
+        ''' comparing Nothing gives no match, so it throws like any unlisted value.
         ''' </summary>
         Public Shared Function GetString(period As UserStatsDatePeriod?) As String
             Select Case period
+                Case UserStatsDatePeriod.All
+                    Return All
                 Case UserStatsDatePeriod.OneDay
                     Return OneDay
                 Case UserStatsDatePeriod.OneMonth

@@ -22,7 +22,7 @@ Namespace My
         End Property
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://api.telrolin.com/Rest/1/")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.telrolin.com/Rest/1/")> _
         Public ReadOnly Property RestBaseUrl() As String
             Get
                 Return CType(Me("RestBaseUrl"), String)

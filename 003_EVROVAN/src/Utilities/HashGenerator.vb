@@ -49,6 +49,7 @@ Friend NotInheritable Class HashGenerator
 
         ' Compute a byte array
         Dim result As Byte() = md5.ComputeHash(objectAsBytes)
+        md5.Dispose()
 
         ' Two uppercase hex digits per byte: 16 MD5 bytes give a 32-character key, and byte 10
         ' becomes "0A".

@@ -23,8 +23,8 @@ namespace EVROVAN.Utilities
         public static string GetLoginUserPost(string username, string password)
         {
             StringBuilder query = new StringBuilder();
-            query.AppendFormat("login={0}", username);
-            query.AppendFormat("&pass={0}", password);
+            query.AppendFormat("login={0}", System.Uri.EscapeDataString(username));
+            query.AppendFormat("&pass={0}", System.Uri.EscapeDataString(password));
             return query.ToString();
         }
 
@@ -35,7 +35,7 @@ namespace EVROVAN.Utilities
         public static string GetLogoutUserPost(string sessionId)
         {
             StringBuilder query = new StringBuilder();
-            query.AppendFormat("session_token={0}", sessionId);
+            query.AppendFormat("session_token={0}", System.Uri.EscapeDataString(sessionId));
             return query.ToString();
         }
 
@@ -46,7 +46,7 @@ namespace EVROVAN.Utilities
         public static string CreateUserGalleryPost(string galleryName)
         {
             StringBuilder query = new StringBuilder();
-            query.AppendFormat("name={0}", galleryName);
+            query.AppendFormat("name={0}", System.Uri.EscapeDataString(galleryName));
             return query.ToString();
         }
 
@@ -57,7 +57,7 @@ namespace EVROVAN.Utilities
         public static string DeleteUserGalleryPost(string galleryId)
         {
             StringBuilder query = new StringBuilder();
-            query.AppendFormat("id={0}", galleryId);
+            query.AppendFormat("id={0}", System.Uri.EscapeDataString(galleryId));
             return query.ToString();
         }
 
@@ -73,7 +73,7 @@ namespace EVROVAN.Utilities
 
             if (!string.IsNullOrEmpty(galleryId))
             {
-                query.AppendFormat("&id={0}", galleryId);
+                query.AppendFormat("&id={0}", System.Uri.EscapeDataString(galleryId));
             }
 
             return query.ToString();
@@ -91,7 +91,7 @@ namespace EVROVAN.Utilities
 
             if (!string.IsNullOrEmpty(galleryId))
             {
-                query.AppendFormat("&id={0}", galleryId);
+                query.AppendFormat("&id={0}", System.Uri.EscapeDataString(galleryId));
             }
 
             return query.ToString();
@@ -110,7 +110,7 @@ namespace EVROVAN.Utilities
 
             if (!string.IsNullOrEmpty(galleryId))
             {
-                query.AppendFormat("&id={0}", galleryId);
+                query.AppendFormat("&id={0}", System.Uri.EscapeDataString(galleryId));
             }
 
             return query.ToString();
@@ -128,7 +128,7 @@ namespace EVROVAN.Utilities
 
             if (!string.IsNullOrEmpty(galleryId))
             {
-                query.AppendFormat("&id={0}", galleryId);
+                query.AppendFormat("&id={0}", System.Uri.EscapeDataString(galleryId));
             }
 
             return query.ToString();
@@ -146,7 +146,7 @@ namespace EVROVAN.Utilities
 
             if (!string.IsNullOrEmpty(galleryId))
             {
-                query.AppendFormat("&id={0}", galleryId);
+                query.AppendFormat("&id={0}", System.Uri.EscapeDataString(galleryId));
             }
 
             return query.ToString();

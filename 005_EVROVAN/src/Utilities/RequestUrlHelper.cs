@@ -8,7 +8,7 @@ using EVROVAN.Entities;
 namespace EVROVAN.Utilities {
     /// <summary>Static helper class to make Telrolin REST API's queries.</summary>
     internal sealed class RequestUrlHelper {
-        private static string _BaseUrl = "http://api.telrolin.com/Rest/1/";
+        private static string _BaseUrl = "https://api.telrolin.com/Rest/1/";
 
         #region Constructor
 

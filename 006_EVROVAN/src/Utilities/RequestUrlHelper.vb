@@ -254,13 +254,12 @@ Namespace Utilities
             ' With Filters set to Nothing, no filter parameter is added and only the plain search
             ' parameters are sent.
             If request.Filters IsNot Nothing Then
-                ' A content_type flag is sent only when ContentType equals that type and is not
-                ' All. Each flag is tested against the single ContentType value, so at most one is
-                ' sent, and All sends none.
-                AppendParameter(strBuilder, "search_parameters[filters][content_type:illustration]", "1", Function() (request.Filters.ContentType = SearchResultsContentType.Illustration) And (Not request.Filters.ContentType = SearchResultsContentType.All))
-                AppendParameter(strBuilder, "search_parameters[filters][content_type:photo]", "1", Function() (request.Filters.ContentType = SearchResultsContentType.Photo) And (Not request.Filters.ContentType = SearchResultsContentType.All))
-                AppendParameter(strBuilder, "search_parameters[filters][content_type:video]", "1", Function() (request.Filters.ContentType = SearchResultsContentType.Video) And (Not request.Filters.ContentType = SearchResultsContentType.All))
-                AppendParameter(strBuilder, "search_parameters[filters][content_type:vector]", "1", Function() (request.Filters.ContentType = SearchResultsContentType.Vector) And (Not request.Filters.ContentType = SearchResultsContentType.All))
+                ' A content_type flag is sent when ContentType holds that type and is not All, so
+                ' a combination sends each of its flags, and All sends none.
+                AppendParameter(strBuilder, "search_parameters[filters][content_type:illustration]", "1", Function() (request.Filters.ContentType And SearchResultsContentType.Illustration) = SearchResultsContentType.Illustration And (Not request.Filters.ContentType = SearchResultsContentType.All))
+                AppendParameter(strBuilder, "search_parameters[filters][content_type:photo]", "1", Function() (request.Filters.ContentType And SearchResultsContentType.Photo) = SearchResultsContentType.Photo And (Not request.Filters.ContentType = SearchResultsContentType.All))
+                AppendParameter(strBuilder, "search_parameters[filters][content_type:video]", "1", Function() (request.Filters.ContentType And SearchResultsContentType.Video) = SearchResultsContentType.Video And (Not request.Filters.ContentType = SearchResultsContentType.All))
+                AppendParameter(strBuilder, "search_parameters[filters][content_type:vector]", "1", Function() (request.Filters.ContentType And SearchResultsContentType.Vector) = SearchResultsContentType.Vector And (Not request.Filters.ContentType = SearchResultsContentType.All))
 
                 AppendParameter(strBuilder, "search_parameters[filters][offensive:2]", "1", Function() request.Filters.Offensive)
                 AppendParameter(strBuilder, "search_parameters[filters][isolated:on]", "1", Function() request.Filters.IsolatedContents)
@@ -707,10 +706,9 @@ Namespace Utilities
                 strBuild.Append("&")
             End If
 
-            ' The value is inserted in its ToString form exactly as given, and nothing here
-            ' escapes it. Text from callers, such as Words or ColorName, reaches the url
-            ' unchanged.
-            strBuild.AppendFormat("{0}={1}", parameterName, parameterValue)
+            ' The value is inserted in its ToString form, escaped, so text from callers, such as
+            ' Words or ColorName, cannot break the url.
+            strBuild.AppendFormat("{0}={1}", parameterName, Uri.EscapeDataString(Convert.ToString(parameterValue)))
 
         End Sub
 
@@ -733,7 +731,7 @@ Namespace Utilities
                     strBuild.Append("&")
                 End If
 
-                strBuild.AppendFormat("{0}={1}", parameterName, parameterValue)
+                strBuild.AppendFormat("{0}={1}", parameterName, Uri.EscapeDataString(Convert.ToString(parameterValue)))
 
             End If
 
@@ -754,7 +752,7 @@ Namespace Utilities
 
             ' This overload always invokes the lambda. Use the conditional overload for anything
             ' that may be empty, such as Nullable.Value.
-            strBuild.AppendFormat("{0}={1}", parameterName, parameterLambda.Invoke)
+            strBuild.AppendFormat("{0}={1}", parameterName, Uri.EscapeDataString(Convert.ToString(parameterLambda.Invoke)))
 
         End Sub
 
@@ -778,7 +776,7 @@ Namespace Utilities
                     strBuild.Append("&")
                 End If
 
-                strBuild.AppendFormat("{0}={1}", parameterName, parameterLambda.Invoke)
+                strBuild.AppendFormat("{0}={1}", parameterName, Uri.EscapeDataString(Convert.ToString(parameterLambda.Invoke)))
 
             End If
 

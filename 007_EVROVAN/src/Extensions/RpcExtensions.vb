@@ -160,7 +160,8 @@ Namespace Extensions
 
             Dim result = [default]
 
-            If xmlStruct.ContainsKey(key) Then
+            ' A Nothing value is treated the same as a missing key.
+            If xmlStruct.ContainsKey(key) AndAlso xmlStruct(key) IsNot Nothing Then
                 Dim dateTimeFormatInfo = New DateTimeFormatInfo() With {
                     .ShortDatePattern = "yyyy-MM-dd HH:mm:ss",
                     .LongDatePattern = "yyyy-MM-dd HH:mm:ss"

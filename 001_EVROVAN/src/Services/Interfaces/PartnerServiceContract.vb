@@ -7,7 +7,7 @@ Namespace Services.Interfaces
     ''' request is ever started from this class. The class is MustInherit, so it cannot be created
     ''' on its own.
     ''' </summary>
-    <ContractClass(GetType(PartnerServiceContract))>
+    <ContractClassFor(GetType(IPartnerService))>
     Public MustInherit Class PartnerServiceContract
         Implements IPartnerService
 

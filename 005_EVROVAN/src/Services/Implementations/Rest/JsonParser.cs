@@ -111,6 +111,7 @@ namespace EVROVAN.Services.Implementations.Rest
             int bracket = 0;
             int dqIdx = sIdx;
             int doubleQuote = 0;
+            bool escaped = false;
 
             bool overLoadJsonObject = false;
 
@@ -118,7 +119,13 @@ namespace EVROVAN.Services.Implementations.Rest
             {
                 #region Parsing
                 char c = str[i];
-                if (c == ':')
+                if (escaped || (c == '\\' && doubleQuote == 1))
+                {
+                    // a backslash in a string escapes the next character
+                    escaped = !escaped;
+                    overLoadJsonObject = i == str.Length - 1;
+                }
+                else if (c == ':')
                 {
                     if (bracket == 0 & columnIndex == -1)
                     {
@@ -171,6 +178,7 @@ namespace EVROVAN.Services.Implementations.Rest
                     {
                         value = str.Substring(columnIndex + 1, i - columnIndex - 1);
                     }
+                    value = value.Trim();
                     dqIdx = i + 1;
                     columnIndex = -1;
                     if (value.StartsWith("{"))
@@ -183,7 +191,7 @@ namespace EVROVAN.Services.Implementations.Rest
                     }
                     else if (value.StartsWith("\""))
                     {
-                        jsonObject.Add(key, value.Replace("\"", ""));
+                        jsonObject.Add(key, System.Text.RegularExpressions.Regex.Unescape(value.Substring(1, value.Length - 2)));
                     }
                     else
                         jsonObject.Add(key, value);
@@ -213,21 +221,23 @@ namespace EVROVAN.Services.Implementations.Rest
             if (!String.IsNullOrEmpty(propertyValue))
             {
                 int endIndex = 0, startIndex = 0;
+                bool hasMoreItems;
                 do
                 {
                     string inner = ExtractInnerString(propertyValue, ref startIndex, ref endIndex);
                     if (!String.IsNullOrEmpty(inner))
                     {
-                        result.Add(ExtractSingleJsonObject(inner));
+                        result.Add(ExtractSingleJsonObject(propertyValue.Substring(startIndex, endIndex - startIndex + 1)));
                     }
 
 
-                    if (endIndex < propertyValue.Length - 1)
+                    hasMoreItems = endIndex < propertyValue.Length - 1;
+                    if (hasMoreItems)
                     {
                         propertyValue = propertyValue.Substring(endIndex + 1);
                     }
                 }
-                while (endIndex < propertyValue.Length - 1);
+                while (hasMoreItems);
             }
 
 

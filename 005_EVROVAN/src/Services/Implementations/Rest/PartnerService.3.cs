@@ -242,7 +242,7 @@ public partial class PartnerService : BaseService, IPartnerService {
 			if (compImage == null) {
 				compImage = _Requester.GetResponseBytes(url);
 
-				var firstChars = compImage.Select(kar => char.ConvertFromUtf32(kar)).Take(20).Aggregate((current, item) => current += item);
+				var firstChars = compImage.Select(kar => char.ConvertFromUtf32(kar)).Take(20).Aggregate("", (current, item) => current += item);
 				if (firstChars.ToLower().StartsWith("bad")) {
 					TelrolinException ex = new TelrolinException(TelrolinErrorMessages.GetMessageByErrorCode("101"));
 					ex.Code = "101";
@@ -269,7 +269,7 @@ public partial class PartnerService : BaseService, IPartnerService {
 
 													if (ex == null) {
 														if (responseArray != null) {
-															var firstChars = responseArray.Select(kar => char.ConvertFromUtf32(kar)).Take(20).Aggregate((current, item) => current += item);
+															var firstChars = responseArray.Select(kar => char.ConvertFromUtf32(kar)).Take(20).Aggregate("", (current, item) => current += item);
 															if (firstChars.ToLower().StartsWith("bad")) {
 																eventArgs = new GetMediaCompFromMediaUrlCompletedEventArgs()
 																				{

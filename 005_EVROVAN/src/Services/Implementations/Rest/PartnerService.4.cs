@@ -192,7 +192,7 @@ namespace EVROVAN.Services.Implementations.Rest
 
                 LoginUserCompletedEventArgs e;
 
-                if (jsonObject.ContainsKey("session_token"))
+                if (jsonObject != null && jsonObject.ContainsKey("session_token"))
                 {
                     string sessionId = jsonObject.GetValue<string>("session_token", null);
                     e = new LoginUserCompletedEventArgs()

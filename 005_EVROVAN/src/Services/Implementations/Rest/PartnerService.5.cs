@@ -393,7 +393,7 @@ namespace EVROVAN.Services.Implementations.Rest
             if (ex == null)
             {
                 var singleObject = _JsonParser.ParseIntoSingleObject(responseString);
-                if (singleObject.ContainsKey("id"))
+                if (singleObject != null && singleObject.ContainsKey("id"))
                 {
                     string galleryCreatedId = singleObject.GetValue<string>("id", null);
                     OnCreateUserGalleryCompleted(new CreateUserGalleryCompletedEventArgs

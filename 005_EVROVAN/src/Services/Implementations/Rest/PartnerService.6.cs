@@ -62,7 +62,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 JsonObject jsonObj = this._JsonParser.ParseIntoSingleObject(responseString);
 
                 DeleteUserGalleryCompletedEventArgs evArgs;
-                if (jsonObj.ContainsKey("deleteUserGallery"))
+                if (jsonObj != null && jsonObj.ContainsKey("deleteUserGallery"))
                 {
                     evArgs = new DeleteUserGalleryCompletedEventArgs()
                                  {
@@ -204,7 +204,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 JsonObject jsonObj = this._JsonParser.ParseIntoSingleObject(responseString);
 
                 AddToUserGalleryCompletedEventArgs evArgs;
-                if (jsonObj.ContainsKey("addtousergallery"))
+                if (jsonObj != null && jsonObj.ContainsKey("addtousergallery"))
                 {
                     evArgs = new AddToUserGalleryCompletedEventArgs()
                     {
@@ -349,7 +349,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 JsonObject jsonObj = this._JsonParser.ParseIntoSingleObject(responseString);
 
                 RemoveFromUserGalleryCompletedEventArgs evArgs;
-                if (jsonObj.ContainsKey("removefromusergallery"))
+                if (jsonObj != null && jsonObj.ContainsKey("removefromusergallery"))
                 {
                     evArgs = new RemoveFromUserGalleryCompletedEventArgs()
                     {

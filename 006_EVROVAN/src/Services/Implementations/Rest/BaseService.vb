@@ -138,7 +138,7 @@ Public MustInherit Class BaseService
     If ex Is Nothing Then
       Dim resultObject As JsonObject = Me._JsonParser.ParseIntoSingleObject(responseString)
 
-      If resultObject.ContainsKey("test") Then
+      If resultObject IsNot Nothing AndAlso resultObject.ContainsKey("test") Then
         Dim eventArgs As New TestCompletedEventArgs() With {.Error = Nothing,
                                                             .UserState = stateObject}
 
@@ -148,7 +148,7 @@ Public MustInherit Class BaseService
         Me.OnTestCompleted(eventArgs)
 
       Else
-        ' A reply without a "test" key counts as failure but carries no Error.
+        ' A reply that does not parse or has no "test" key counts as failure but carries no Error.
         Dim eventArgs As New TestCompletedEventArgs() With {.Error = Nothing,
                                                             .UserState = stateObject}
 
@@ -263,12 +263,12 @@ Public MustInherit Class BaseService
 #Region "Protected Methods"
 
   ''' <summary>
-  ''' Never returns normally: a WebException is replaced by the mapped TelrolinException, anything
-  ''' else is rethrown.
+  ''' Never returns normally: a WebException is replaced by the mapped TelrolinException when its
+  ''' response gives one, anything else is rethrown.
   ''' </summary>
   Protected Sub ManageException(ex As Exception)
     If TypeOf ex Is System.Net.WebException Then
-      Throw Me.CreateException(DirectCast(ex, System.Net.WebException))
+      Throw If(Me.CreateException(DirectCast(ex, System.Net.WebException)), ex)
     Else
       Throw ex
     End If

@@ -57,11 +57,12 @@ Friend NotInheritable Class BaseServiceMapping
     End Sub
 
     ''' <summary>
-    ''' Returns Nothing, not an empty sequence, when there is no "languages" object.
+    ''' Gets the "languages" object that the TelrolinData map resolved; returns Nothing, not an
+    ''' empty sequence, when there is none.
     ''' </summary>
     Private Shared Function InlineGetLanguages(ByVal a As JsonObject) As IEnumerable(Of Language)
 
-        Dim languagesObject As JsonObject = a.GetValue(Of JsonObject)("languages", Nothing)
+        Dim languagesObject As JsonObject = a
 
         If languagesObject IsNot Nothing Then
 

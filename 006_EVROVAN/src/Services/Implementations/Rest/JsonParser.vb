@@ -130,11 +130,17 @@ Friend Class JsonParser
         Dim numOpenBraces As Integer = 0
         Dim numQuotes As Integer = 0
         Dim wasCommaJustHit As Boolean = False
+        Dim isEscaped As Boolean = False
 
         ' lets get this property name/value pair
         For i As Integer = 0 To str.Length - 1
             Dim c As Char = str(i)
-            If c = ":"C Then
+            If isEscaped OrElse (c = "\"C AndAlso numQuotes = 1) Then
+                ' A backslash in a string escapes the next character, so an escaped quote does
+                ' not end the string.
+                isEscaped = Not isEscaped
+                wasCommaJustHit = i = str.Length - 1
+            ElseIf c = ":"C Then
                 ' Only the first colon at depth zero splits a pair, so later colons stay in the
                 ' value.
                 If (numOpenBraces = 0) And (colonIndex = -1) Then
@@ -171,6 +177,7 @@ Friend Class JsonParser
                 Else
                     propertyValue = str.Substring(colonIndex + 1, i - colonIndex - 1)
                 End If
+                propertyValue = propertyValue.Trim()
                 startIndex = i + 1
                 colonIndex = -1
 
@@ -182,7 +189,7 @@ Friend Class JsonParser
                 ElseIf propertyValue.StartsWith("[") Then
                     result.Add(propertyName, ExtractArrayJsonObjects(propertyValue))
                 ElseIf propertyValue.StartsWith("""") Then
-                    result.Add(propertyName, propertyValue.Replace("""", ""))
+                    result.Add(propertyName, System.Text.RegularExpressions.Regex.Unescape(propertyValue.Substring(1, propertyValue.Length - 2)))
                 Else
                     'its just a literal so add it as a string
                     result.Add(propertyName, propertyValue)
@@ -228,7 +235,7 @@ Friend Class JsonParser
                 If Not String.IsNullOrEmpty(innerString) Then
 
                     ' rather than reinvent the wheel, lets use parse to do it
-                    jsonObjectList.Add(ExtractSingleJsonObject(innerString))
+                    jsonObjectList.Add(ExtractSingleJsonObject(propertyValue.Substring(startIndex, endIndex - startIndex + 1)))
 
                 End If
 

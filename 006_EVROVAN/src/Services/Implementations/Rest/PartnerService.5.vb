@@ -83,7 +83,7 @@ Namespace Services.Implementations.Rest
                     Dim galleries As IEnumerable(Of Gallery) = AutoMapper.Mapper.Map(Of IEnumerable(Of JsonObject), IEnumerable(Of Gallery))(jsonArray)
                     ' The list is stored before the event is raised, so a handler that calls
                     ' GetUserGalleriesAsync again gets this same result from cache.
-                    ' CreateUserGalleryAsync and DeleteUserGalleryAsync never touch this entry.
+                    ' CreateUserGalleryAsync and DeleteUserGalleryAsync clear this entry.
                     SetResultInCache("GetUserGalleries", RequestUrlHelper.GetUserGalleriesUrl(), values.Item1, galleries)
 
                     Dim e As GetUserGalleriesCompletedEventArgs = New GetUserGalleriesCompletedEventArgs() With {
@@ -340,6 +340,7 @@ Namespace Services.Implementations.Rest
                 ' Anything else is reported with the default message and an empty code.
                 If (json IsNot Nothing AndAlso json.ContainsKey("id")) Then
                     Dim galleryId As String = json.GetValue("id", CType(Nothing, String))
+                    SetResultInCache(Of IEnumerable(Of Gallery))("GetUserGalleries", RequestUrlHelper.GetUserGalleriesUrl(), values.Item1, Nothing)
                     Dim e As CreateUserGalleryCompletedEventArgs = New CreateUserGalleryCompletedEventArgs() With {
                         .Error = Nothing,
                         .SessionId = values.Item1,
@@ -427,6 +428,7 @@ Namespace Services.Implementations.Rest
                 Dim json As JsonObject = _JsonParser.ParseIntoSingleObject(responseString)
 
                 If (json IsNot Nothing AndAlso json.ContainsKey("deleteUserGallery")) Then
+                    SetResultInCache(Of IEnumerable(Of Gallery))("GetUserGalleries", RequestUrlHelper.GetUserGalleriesUrl(), values.Item1, Nothing)
                     Dim e As DeleteUserGalleryCompletedEventArgs = New DeleteUserGalleryCompletedEventArgs() With {
                         .Error = Nothing,
                         .SessionId = values.Item1,

@@ -14,13 +14,14 @@ Namespace Services.Implementations.Rest
 
         ''' <summary>
         ''' Runs once, before the first instance or shared member is used, so the AutoMapper
-        ''' mappings exist before any callback maps a reply. Exceptions from the mapping setup are
-        ''' caught here and not rethrown.
+        ''' mappings exist before any callback maps a reply. An exception from the mapping setup is
+        ''' rethrown, so it surfaces as the type initialization error.
         ''' </summary>
         Shared Sub New()
             Try
                 PartnerServiceMapping.DefineMapping()
             Catch ex As Exception
+                Throw
             End Try
         End Sub
 

@@ -557,7 +557,7 @@ Namespace Services.Implementations.Rest
                 End Function)
             Mapper.CreateMap(Of JsonObject, GalleryTheme)() _
             .ForMember(Function(a As GalleryTheme) a.Id, Sub(x) x.MapFrom(Function(a) a.GetValue(Of Integer)("id", Nothing))) _
-            .ForMember(Function(a As GalleryTheme) a.Id, Sub(x) x.MapFrom(Function(a) a.GetValue(Of Integer)("theme_id", Nothing))) _
+            .ForMember(Function(a As GalleryTheme) a.Id, Sub(x) x.MapFrom(Function(a) a.GetValue(Of Integer)("theme_id", a.GetValue(Of Integer)("id", Nothing)))) _
             .ForMember(Function(a As GalleryTheme) a.Name, Sub(x) x.MapFrom(Function(a) a.GetValue(Of String)("name", Nothing))) _
             .ForMember(Function(a As GalleryTheme) a.Galleries, Sub(x) x.ResolveUsing(
                 Function(a As JsonObject) As Object

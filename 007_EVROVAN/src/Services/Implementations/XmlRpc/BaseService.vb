@@ -193,7 +193,10 @@ Namespace Services.Implementations.XmlRpc
                             .Result = False,
                             .UserState = res.AsyncState})
                 Else
-                    Throw
+                    OnTestCompleted(New TestCompletedEventArgs() With {
+                            .Error = New [Error] With {.Code = "", .Message = excp.Message},
+                            .Result = False,
+                            .UserState = res.AsyncState})
                 End If
             End Try
         End Sub
@@ -254,7 +257,7 @@ Namespace Services.Implementations.XmlRpc
             Dim res As XmlRpcAsyncResult = CType(asr, XmlRpcAsyncResult)
             Dim rpc As ISearch = DirectCast(res.ClientProtocol, ISearch)
             Try
-                Dim xmlTelrolinData As XmlRpcStruct = rpc.EndTest(asr)
+                Dim xmlTelrolinData As XmlRpcStruct = rpc.EndGetData(asr)
                 Dim data = Mapper.Map(Of XmlRpcStruct, TelrolinData)(xmlTelrolinData)
 
                 ' The result is cached before the event is raised, so a handler that calls GetData
@@ -275,7 +278,10 @@ Namespace Services.Implementations.XmlRpc
                             .Result = False,
                             .UserState = res.AsyncState})
                 Else
-                    Throw
+                    OnGetDataCompleted(New GetDataCompletedEventArgs() With {
+                            .Error = New [Error] With {.Code = "", .Message = excp.Message},
+                            .Result = False,
+                            .UserState = res.AsyncState})
                 End If
             End Try
         End Sub

@@ -79,9 +79,8 @@ Partial Public Class PartnerService
                 OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item3})
 
             Else
-                ' Non-fault exceptions leave the callback on the thread that completed the
-                ' request. They are not reported through GetTagsCompleted.
-                Throw
+                ' Non-fault exceptions are reported through GetTagsCompleted with their message.
+                OnGetTagsCompleted(New GetTagsCompletedEventArgs With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = data.Item3})
             End If
         End Try
     End Sub
@@ -166,7 +165,7 @@ Partial Public Class PartnerService
                 OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item2})
 
             Else
-                Throw
+                OnGetGalleriesCompleted(New GetGalleriesCompletedEventArgs With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = data.Item2})
             End If
         End Try
     End Sub
@@ -268,9 +267,8 @@ Partial Public Class PartnerService
                 'OnComplete
                 OnGetColorsCompleted(New GetColorsCompletedEventArgs() With {.Error = Nothing, .Result = True, .Colors = colors, .UserState = data.Item2})
             Else
-                ' This is not an XmlRpcFaultException, so the catch below rethrows it instead of
-                ' raising GetColorsCompleted. A reply without a "colors" member never reaches the
-                ' event.
+                ' This is not an XmlRpcFaultException, so the catch below reports it with its
+                ' message and an empty code.
                 Throw New TelrolinException("Incorrect Xml-Rpc format from server!")
             End If
 
@@ -280,7 +278,7 @@ Partial Public Class PartnerService
                 OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(faultEx), .Result = False, .UserState = data.Item2})
 
             Else
-                Throw
+                OnGetColorsCompleted(New GetColorsCompletedEventArgs With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = data.Item2})
             End If
         End Try
     End Sub

@@ -30,9 +30,8 @@ Partial Public Class PartnerService
                 Dim xmlRpcException = DirectCast(ex, XmlRpcFaultException)
                 OnGetCountriesCompleted(New GetCountriesCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(xmlRpcException), .Result = False, .UserState = state.Item2})
             Else
-                ' Only service faults become an error event. Any other exception propagates out of
-                ' the callback and no completed event is raised for it.
-                Throw
+                ' Any other exception is reported with its message and an empty code.
+                OnGetCountriesCompleted(New GetCountriesCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = state.Item2})
             End If
         End Try
     End Sub
@@ -151,7 +150,7 @@ Partial Public Class PartnerService
                 Dim xmlRpcException As XmlRpcFaultException = ex
                 OnGetSearchResultsCompleted(New GetSearchResultsCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(xmlRpcException), .Result = False, .UserState = state.Item3})
             Else
-                Throw
+                OnGetSearchResultsCompleted(New GetSearchResultsCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = state.Item3})
             End If
         End Try
 
@@ -219,7 +218,7 @@ Partial Public Class PartnerService
                 Dim xmlRpcException As XmlRpcFaultException = ex
                 OnGetMediaDataCompleted(New GetMediaDataCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(xmlRpcException), .Result = False, .UserState = state.Item4})
             Else
-                Throw
+                OnGetMediaDataCompleted(New GetMediaDataCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = state.Item4})
             End If
         End Try
     End Sub

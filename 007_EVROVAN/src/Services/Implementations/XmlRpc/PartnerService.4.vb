@@ -24,8 +24,8 @@ Namespace Services.Implementations.XmlRpc
 
         ''' <summary>
         ''' Completion callback for the galleries request. The End call must run before anything is
-        ''' cached or raised. Only XML-RPC faults turn into a failed completed event; any other
-        ''' exception is rethrown on the thread that ran the callback, and no event is raised.
+        ''' cached or raised. XML-RPC faults turn into a failed completed event with the mapped
+        ''' Error; any other exception into one with its message and an empty code.
         ''' </summary>
         Private Sub GetMediaGalleriesCallBack(ByVal asr As System.IAsyncResult)
             Dim xrar As XmlRpcAsyncResult = CType(asr, XmlRpcAsyncResult)
@@ -63,7 +63,13 @@ Namespace Services.Implementations.XmlRpc
                        .UserState = state.Item4
                     })
                 Else
-                    Throw
+                    OnGetMediaGalleriesCompleted(New GetMediaGalleriesCompletedEventArgs With
+                    {
+                       .Error = New [Error] With {.Code = "", .Message = ex.Message},
+                       .Result = False,
+                       .MediaId = state.Item1,
+                       .UserState = state.Item4
+                    })
                 End If
             End Try
 
@@ -165,7 +171,12 @@ Namespace Services.Implementations.XmlRpc
                                                .MediaId = state.Item1, .UserState = state.Item2
                                            })
                 Else
-                    Throw
+                    OnGetMediaCompCompleted(New GetMediaCompCompletedEventArgs With
+                                            {
+                                               .Error = New [Error] With {.Code = "", .Message = ex.Message},
+                                               .Result = False,
+                                               .MediaId = state.Item1, .UserState = state.Item2
+                                           })
                 End If
 
             End Try
@@ -303,7 +314,14 @@ Namespace Services.Implementations.XmlRpc
                                                    .SessionId = Nothing
                                                })
                 Else
-                    Throw
+                    OnLoginUserCompleted(New LoginUserCompletedEventArgs With
+                                                {
+                                                   .Error = New [Error] With {.Code = "", .Message = ex.Message},
+                                                   .Result = False,
+                                                   .Username = Username.Item1,
+                                                   .UserState = Username.Item2,
+                                                   .SessionId = Nothing
+                                               })
                 End If
 
             End Try
@@ -400,7 +418,13 @@ Namespace Services.Implementations.XmlRpc
                        .UserState = sessionId.Item2
                     })
                 Else
-                    Throw
+                    OnLogoutUserCompleted(New LogoutUserCompletedEventArgs With
+                    {
+                       .Error = New [Error] With {.Code = "", .Message = ex.Message},
+                       .Result = False,
+                       .SessionId = sessionId.Item1,
+                       .UserState = sessionId.Item2
+                    })
                 End If
 
             End Try

@@ -61,7 +61,7 @@ Namespace Services.Implementations.XmlRpc
 
         ''' <summary>
         ''' This runs when the begun request completes. Every outcome is reported through
-        ''' GetUserDataCompleted except exceptions that are neither faults nor ill-formed XML.
+        ''' GetUserDataCompleted.
         ''' </summary>
         Private Sub GetUserDataCallBack(ByVal asr As IAsyncResult)
             Dim xmlRpcAsyncResult As XmlRpcAsyncResult = CType(asr, XmlRpcAsyncResult)
@@ -85,9 +85,8 @@ Namespace Services.Implementations.XmlRpc
                 ElseIf TypeOf ex Is XmlRpcIllFormedXmlException Then
                     OnGetUserDataCompleted(New GetUserDataCompletedEventArgs() With {.Error = New [Error] With {.Code = "21", .Message = "Invalid Session Token"}, .Result = False, .UserState = args.Item2, .SessionId = args.Item1})
                 Else
-                    ' This rethrows on the thread running the callback, not to the caller of
-                    ' GetUserDataAsync, and no GetUserDataCompleted is raised.
-                    Throw
+                    ' Any other failure, such as a network error, is reported with its message.
+                    OnGetUserDataCompleted(New GetUserDataCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .SessionId = args.Item1, .UserState = args.Item2})
                 End If
             End Try
         End Sub
@@ -177,8 +176,8 @@ Namespace Services.Implementations.XmlRpc
                 ElseIf TypeOf ex Is XmlRpcIllFormedXmlException Then
                     OnGetUserStatsCompleted(New GetUserStatsCompletedEventArgs() With {.Error = New [Error] With {.Code = "21", .Message = "Invalid Session Token"}, .Result = False, .UserState = args.Item2, .SessionId = args.Item1})
                 Else
-                    ' This is rethrown on the callback thread, and no completed event is raised.
-                    Throw
+                    ' Any other failure is reported with its message.
+                    OnGetUserStatsCompleted(New GetUserStatsCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .SessionId = args.Item1, .UserState = args.Item2})
                 End If
             End Try
         End Sub
@@ -266,8 +265,8 @@ Namespace Services.Implementations.XmlRpc
                 ElseIf TypeOf ex Is XmlRpcIllFormedXmlException Then
                     OnGetUserGalleriesCompleted(New GetUserGalleriesCompletedEventArgs() With {.Error = New [Error] With {.Code = "21", .Message = "Invalid Session Token"}, .Result = False, .UserState = args.Item2, .SessionId = args.Item1})
                 Else
-                    ' This is rethrown on the callback thread, and no completed event is raised.
-                    Throw
+                    ' Any other failure is reported with its message.
+                    OnGetUserGalleriesCompleted(New GetUserGalleriesCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .SessionId = args.Item1, .UserState = args.Item2})
                 End If
             End Try
 

@@ -267,9 +267,13 @@ Namespace Services.Implementations.XmlRpc
                                                                                         .MediaPerPage = state.Item4,
                                                                                         .UserState = state.Item7})
                 Else
-                    ' Other failures escape the callback, and no completed event is raised for
-                    ' them.
-                    Throw
+                    ' Other failures are reported with their message.
+                    OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {.[Error] = New [Error] With {.Code = "", .Message = ex.Message},
+                                                                                        .Result = False,
+                                                                                        .SessionId = state.Item1,
+                                                                                        .PageNumber = state.Item3,
+                                                                                        .MediaPerPage = state.Item4,
+                                                                                        .UserState = state.Item7})
                 End If
             End Try
         End Sub
@@ -398,8 +402,18 @@ Namespace Services.Implementations.XmlRpc
                                                                                           .GalleryName = state.Item2,
                                                                                           .UserState = state.Item3,
                                                                                           .SessionId = state.Item1})
+                ElseIf TypeOf ex Is XmlRpcIllFormedXmlException Then
+                    Me.OnCreateUserGalleryCompleted(New CreateUserGalleryCompletedEventArgs() With {.[Error] = New [Error]() With {.Code = "21", .Message = "Invalid Session Token"},
+                                                                                          .Result = False,
+                                                                                          .GalleryName = state.Item2,
+                                                                                          .UserState = state.Item3,
+                                                                                          .SessionId = state.Item1})
                 Else
-                    Throw
+                    OnCreateUserGalleryCompleted(New CreateUserGalleryCompletedEventArgs() With {.[Error] = New [Error] With {.Code = "", .Message = ex.Message},
+                                                                                          .Result = False,
+                                                                                          .GalleryName = state.Item2,
+                                                                                          .UserState = state.Item3,
+                                                                                          .SessionId = state.Item1})
                 End If
             End Try
         End Sub

@@ -34,8 +34,8 @@ Namespace Services.Implementations.XmlRpc
 
         ''' <summary>
         ''' Runs when a background gallery delete finishes. The state tuple holds session id,
-        ''' gallery id and caller state, in that order. Only service faults reach the completed
-        ''' event. Any other exception is rethrown on the thread that completes the request.
+        ''' gallery id and caller state, in that order. Service faults reach the completed event
+        ''' with the mapped Error, any other exception with its message.
         ''' </summary>
         Private Sub DeleteUserGalleryCallBack(asr As IAsyncResult)
             Dim asyncResult As XmlRpcAsyncResult = CType(asr, XmlRpcAsyncResult)
@@ -61,9 +61,8 @@ Namespace Services.Implementations.XmlRpc
                     Dim fex As XmlRpcFaultException = CType(ex, XmlRpcFaultException)
                     OnDeleteUserGalleryCompleted(New DeleteUserGalleryCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(fex), .Result = False, .GalleryId = t.Item2, .UserState = t.Item3, .SessionId = t.Item1})
                 Else
-                    ' No completed event is raised for non-fault exceptions, so handlers waiting
-                    ' on the event will not hear about them.
-                    Throw
+                    ' Non-fault exceptions are reported with their message.
+                    OnDeleteUserGalleryCompleted(New DeleteUserGalleryCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .GalleryId = t.Item2, .UserState = t.Item3, .SessionId = t.Item1})
                 End If
 
             End Try
@@ -178,7 +177,7 @@ Namespace Services.Implementations.XmlRpc
                     Dim fex As XmlRpcFaultException = CType(ex, XmlRpcFaultException)
                     OnAddToUserGalleryCompleted(New AddToUserGalleryCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(fex), .Result = False, .GalleryId = t.Item3, .UserState = t.Item4, .SessionId = t.Item1, .MediaId = t.Item2})
                 Else
-                    Throw
+                    OnAddToUserGalleryCompleted(New AddToUserGalleryCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .GalleryId = t.Item3, .UserState = t.Item4, .SessionId = t.Item1, .MediaId = t.Item2})
                 End If
 
             End Try
@@ -260,7 +259,7 @@ Namespace Services.Implementations.XmlRpc
             Dim t As Tuple(Of String, Integer, String, Object) = CType(asyncResult.AsyncState, Tuple(Of String, Integer, String, Object))
             Try
                 Dim isSuccess As Boolean = False
-                Dim result As XmlRpcStruct = clientProxy.EndAddToUserGallery(asr)
+                Dim result As XmlRpcStruct = clientProxy.EndRemoveFromUserGallery(asr)
                 If result.ContainsKey("removefromusergallery") Then
                     Dim status As String = result.Item("removefromusergallery").ToString()
                     If String.Compare(status, "SUCCESS", True) = 0 Then
@@ -273,7 +272,7 @@ Namespace Services.Implementations.XmlRpc
                     Dim fex As XmlRpcFaultException = CType(ex, XmlRpcFaultException)
                     OnRemoveFromUserGalleryCompleted(New RemoveFromUserGalleryCompletedEventArgs() With {.Error = Mapper.Map(Of XmlRpcFaultException, [Error])(fex), .Result = False, .GalleryId = t.Item3, .UserState = t.Item4, .SessionId = t.Item1, .MediaId = t.Item2})
                 Else
-                    Throw
+                    OnRemoveFromUserGalleryCompleted(New RemoveFromUserGalleryCompletedEventArgs() With {.Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .GalleryId = t.Item3, .UserState = t.Item4, .SessionId = t.Item1, .MediaId = t.Item2})
                 End If
 
             End Try

@@ -144,8 +144,7 @@ Partial Public Class PartnerService
                                              .EndDate = parameters.Item6, .Period = parameters.Item4, .Range = parameters.Item3,
                                              .StartDate = parameters.Item5, .Type = parameters.Item2, .UserStats = value})
         Catch ex As Exception
-            ' Exceptions other than the two handled here are rethrown on the callback thread, not
-            ' in the code that started the call.
+            ' Exceptions other than faults and ill-formed XML are reported with their message.
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim fex As XmlRpcFaultException = DirectCast(ex, XmlRpcFaultException)
                 OnGetUserAdvancedStatsCompleted(New GetUserAdvancedStatsCompletedEventArgs With {
@@ -160,7 +159,11 @@ Partial Public Class PartnerService
                                                  .Result = False, .UserState = parameters.Item7, .SessionId = parameters.Item1,
                                                  .EndDate = parameters.Item6, .Period = parameters.Item4, .Range = parameters.Item3,
                                                  .StartDate = parameters.Item5, .Type = parameters.Item2, .UserStats = Nothing})
-            Else : Throw
+            Else
+                OnGetUserAdvancedStatsCompleted(New GetUserAdvancedStatsCompletedEventArgs With {
+                                                .Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False, .UserState = parameters.Item7, .SessionId = parameters.Item1,
+                                                 .EndDate = parameters.Item6, .Period = parameters.Item4, .Range = parameters.Item3,
+                                                 .StartDate = parameters.Item5, .Type = parameters.Item2, .UserStats = Nothing})
             End If
         End Try
     End Sub
@@ -227,15 +230,19 @@ Partial Public Class PartnerService
                 .Error = Nothing, .Result = True, .UserState = parameters.Item4, .SessionId = parameters.Item1, .GalleryId = parameters.Item3,
                                              .MediaId = parameters.Item2})
         Catch ex As Exception
-            ' Unlike the stats callback, ill-formed XML is not mapped to code 21 here and is
-            ' rethrown on the callback thread.
+            ' Unlike the stats callback, ill-formed XML is not mapped to code 21 here; it is
+            ' reported with its message.
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim fex As XmlRpcFaultException = DirectCast(ex, XmlRpcFaultException)
                 OnMoveUpMediaInUserGalleryCompleted(New MoveUpMediaInUserGalleryCompletedEventArgs With {
                                                 .Error = Mapper.Map(Of XmlRpcFaultException, [Error])(fex), .Result = False,
                                                  .GalleryId = parameters.Item3, .UserState = parameters.Item4, .SessionId = parameters.Item1,
                                                  .MediaId = parameters.Item2})
-            Else : Throw
+            Else
+                OnMoveUpMediaInUserGalleryCompleted(New MoveUpMediaInUserGalleryCompletedEventArgs With {
+                                                .Error = New [Error] With {.Code = "", .Message = ex.Message}, .Result = False,
+                                                 .GalleryId = parameters.Item3, .UserState = parameters.Item4, .SessionId = parameters.Item1,
+                                                 .MediaId = parameters.Item2})
             End If
         End Try
     End Sub

@@ -34,8 +34,8 @@ Partial Public Class PartnerService
 
             Try
                 ' A server fault comes back from the End call as an XmlRpcFaultException and is
-                ' reported through the event with Result False. Other exception types are not
-                ' caught and leave the callback.
+                ' reported through the event with Result False. Other exceptions are reported
+                ' with their message.
                 proxy.EndMoveDownMediaInUserGallery(asr)
                 OnMoveDownMediaInUserGalleryCompleted(New MoveDownMediaInUserGalleryCompletedEventArgs() _
                                                                         With {.Error = Nothing,
@@ -51,6 +51,16 @@ Partial Public Class PartnerService
                 ' this runs.
                 OnMoveDownMediaInUserGalleryCompleted(New MoveDownMediaInUserGalleryCompletedEventArgs() _
                                                                         With {.Error = AutoMapper.Mapper.Map(Of CookComputing.XmlRpc.XmlRpcFaultException, [Error])(ex),
+                                                                              .Result = False,
+                                                                              .GalleryId = aState.Item3,
+                                                                              .UserState = aState.Item4,
+                                                                              .SessionId = aState.Item1,
+                                                                              .MediaId = aState.Item2})
+
+            Catch ex As Exception
+
+                OnMoveDownMediaInUserGalleryCompleted(New MoveDownMediaInUserGalleryCompletedEventArgs() _
+                                                                        With {.Error = New [Error] With {.Code = "", .Message = ex.Message},
                                                                               .Result = False,
                                                                               .GalleryId = aState.Item3,
                                                                               .UserState = aState.Item4,
@@ -189,6 +199,16 @@ Partial Public Class PartnerService
 
                 OnMoveMediaToTopInUserGalleryCompleted(New MoveMediaToTopInUserGalleryCompletedEventArgs() _
                                                                         With {.Error = AutoMapper.Mapper.Map(Of CookComputing.XmlRpc.XmlRpcFaultException, [Error])(ex),
+                                                                              .Result = False,
+                                                                              .GalleryId = aState.Item3,
+                                                                              .UserState = aState.Item4,
+                                                                              .SessionId = aState.Item1,
+                                                                              .MediaId = aState.Item2})
+
+            Catch ex As Exception
+
+                OnMoveMediaToTopInUserGalleryCompleted(New MoveMediaToTopInUserGalleryCompletedEventArgs() _
+                                                                        With {.Error = New [Error] With {.Code = "", .Message = ex.Message},
                                                                               .Result = False,
                                                                               .GalleryId = aState.Item3,
                                                                               .UserState = aState.Item4,

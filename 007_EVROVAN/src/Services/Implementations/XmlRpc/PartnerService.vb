@@ -12,13 +12,14 @@ Namespace Services.Implementations.XmlRpc
 
         ''' <summary>
         ''' Runs once per application domain, before any instance exists, so every Mapper.Map call
-        ''' below finds the mappings already registered. Any exception from the registration is
-        ''' discarded rather than surfacing as a type initialization error.
+        ''' below finds the mappings already registered. An exception from the registration is
+        ''' rethrown, so it surfaces as the type initialization error with its real cause.
         ''' </summary>
         Shared Sub New()
             Try
                 Call PartnerServiceMapping.DefineMapping()
             Catch e As Exception
+                Throw
             End Try
         End Sub
 
@@ -137,8 +138,8 @@ Namespace Services.Implementations.XmlRpc
                         .UserState = state.Item3
                     })
             Catch e As Exception
-                ' Only service faults become failed results with a mapped Error and no Categories.
-                ' Anything else propagates out of the callback.
+                ' Service faults become failed results with a mapped Error and no Categories;
+                ' anything else with its message.
                 If TypeOf e Is XmlRpcFaultException Then
                     Dim xe = DirectCast(e, XmlRpcFaultException)
 
@@ -149,7 +150,12 @@ Namespace Services.Implementations.XmlRpc
                             .UserState = state.Item3
                         })
                 Else
-                    Throw
+                    OnGetRepresentativeCategoriesCompleted(
+                        New GetRepresentativeCategoriesCompletedEventArgs With {
+                            .Error = New [Error] With {.Code = "", .Message = e.Message},
+                            .Result = False,
+                            .UserState = state.Item3
+                        })
                 End If
             End Try
         End Sub
@@ -294,8 +300,8 @@ Namespace Services.Implementations.XmlRpc
                         .UserState = state.Item3
                     })
             Catch e As Exception
-                ' Only service faults become failed results. Other exceptions propagate out of the
-                ' callback.
+                ' Service faults become failed results with a mapped Error; other exceptions
+                ' with their message.
                 If TypeOf e Is XmlRpcFaultException Then
                     Dim xe = DirectCast(e, XmlRpcFaultException)
 
@@ -306,7 +312,12 @@ Namespace Services.Implementations.XmlRpc
                             .UserState = state.Item3
                         })
                 Else
-                    Throw
+                    OnGetConceptualCategoriesCompleted(
+                        New GetConceptualCategoriesCompletedEventArgs With {
+                            .Error = New [Error] With {.Code = "", .Message = e.Message},
+                            .Result = False,
+                            .UserState = state.Item3
+                        })
                 End If
             End Try
         End Sub

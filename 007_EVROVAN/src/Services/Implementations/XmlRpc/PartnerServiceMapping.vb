@@ -121,16 +121,15 @@ Namespace Services.Implementations.XmlRpc
                   .ForMember(Function(a) a.Words, Sub(x) x.MapFrom(Function(a) a.Words)) _
                   .ForMember(Function(a) a.Filters, Sub(x) x.MapFrom(Function(a) a.Filters))
 
-            ' Each flag is set only when ContentType equals that exact value. 15, the sum of 1, 2,
-            ' 4 and 8, sets only ContentTypeAll, and any other combination, such as 3, sets no
-            ' flag at all.
+            ' Each flag is set when ContentType holds that bit. 15, the sum of 1, 2, 4 and 8, sets
+            ' only ContentTypeAll, and a combination such as 3 sets each of its flags.
             Mapper.CreateMap(Of Entities.SearchFilters, EVROVAN.XmlRpc.SearchFilters)() _
                 .ForMember(Function(a) a.Age, Sub(x) x.MapFrom(Function(a) EVROVAN.XmlRpc.SearchAges.FromEntityAge(a.Age))) _
                 .ForMember(Function(a) a.ContentTypeAll, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 15, 1, 0))) _
-                .ForMember(Function(a) a.ContentTypeIllustration, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 2 And a.ContentType <> 15, 1, 0))) _
-                .ForMember(Function(a) a.ContentTypePhoto, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 1 And a.ContentType <> 15, 1, 0))) _
-                .ForMember(Function(a) a.ContentTypeVector, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 8 And a.ContentType <> 15, 1, 0))) _
-                .ForMember(Function(a) a.ContentTypeVideo, Sub(x) x.MapFrom(Function(a) If(a.ContentType = 4 And a.ContentType <> 15, 1, 0))) _
+                .ForMember(Function(a) a.ContentTypeIllustration, Sub(x) x.MapFrom(Function(a) If((a.ContentType And 2) = 2 And a.ContentType <> 15, 1, 0))) _
+                .ForMember(Function(a) a.ContentTypePhoto, Sub(x) x.MapFrom(Function(a) If((a.ContentType And 1) = 1 And a.ContentType <> 15, 1, 0))) _
+                .ForMember(Function(a) a.ContentTypeVector, Sub(x) x.MapFrom(Function(a) If((a.ContentType And 8) = 8 And a.ContentType <> 15, 1, 0))) _
+                .ForMember(Function(a) a.ContentTypeVideo, Sub(x) x.MapFrom(Function(a) If((a.ContentType And 4) = 4 And a.ContentType <> 15, 1, 0))) _
                 .ForMember(Function(a) a.Offensive, Sub(x) x.MapFrom(Function(a) If(a.Offensive, 1, 0))) _
                 .ForMember(Function(a) a.IsolatedContents, Sub(x) x.MapFrom(Function(a) If(a.IsolatedContents, 1, 0))) _
                 .ForMember(Function(a) a.PanoramicImages, Sub(x) x.MapFrom(Function(a) If(a.PanoramicImages, 1, 0))) _

@@ -162,10 +162,8 @@ Namespace Services.Implementations.XmlRpc
                 ' The test counts as passed when the remote call returns a non-null struct.
                 Me.OnTestCompleted(New EventArgs.TestCompletedEventArgs(asr.AsyncState, struct IsNot Nothing))
             Catch ex As Exception
-                ' Subscribers are told of the failure before the exception is rethrown on the
-                ' callback thread.
+                ' Subscribers are told of the failure; the exception travels in the event args.
                 Me.OnTestCompleted(New EventArgs.TestCompletedEventArgs(asr.AsyncState, False, ex))
-                Throw
             End Try
         End Sub
 
@@ -211,10 +209,8 @@ Namespace Services.Implementations.XmlRpc
                 Dim results = Mapper.Map(Of TelrolinData)(struct)
                 Me.OnGetDataCompleted(New EventArgs.GetDataCompletedEventArgs(asr.AsyncState, results))
             Catch ex As Exception
-                ' Results are Nothing on failure; the exception travels in the event args and is
-                ' then rethrown.
+                ' Results are Nothing on failure; the exception travels in the event args.
                 Me.OnGetDataCompleted(New EventArgs.GetDataCompletedEventArgs(asr.AsyncState, Nothing, ex))
-                Throw
             End Try
         End Sub
 
