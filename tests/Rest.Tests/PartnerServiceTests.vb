@@ -6,7 +6,7 @@ Imports Xunit
 ''' <summary>Each job of the REST PartnerService against the stand-in server.</summary>
 <Collection("server")>
 Public Class PartnerServiceTests
-    Private ReadOnly _Service As New PartnerService(StandInServer.ApiKey)
+    Private ReadOnly _Service As New PartnerService(StandInServer.ApiKey, New CountingCache())
 
     ''' <summary>Hooks a Completion to the named event of the service and returns it.</summary>
     Private Function Completed(Of T)(ByVal eventName As String) As Completion(Of T)
@@ -104,6 +104,11 @@ Public Class PartnerServiceTests
         Dim horizontal = Completed(Of GetSearchResultsCompletedEventArgs)("GetSearchResultsCompleted")
         _Service.GetSearchResultsAsync(New SearchRequest() With {.CountryId = 33, .Filters = New SearchFilters() With {.Orientation = SearchOrientation.Horizontal, .Licenses = SearchResultsLicense.X}}, Nothing)
         Assert.Equal({1001}, horizontal.Wait().MediaList.Select(Function(m) m.Id).OrderBy(Function(i) i))
+
+        Dim videoAndVector = Completed(Of GetSearchResultsCompletedEventArgs)("GetSearchResultsCompleted")
+        _Service.GetSearchResultsAsync(New SearchRequest() With {.Filters = New SearchFilters() With {.ContentType = SearchResultsContentType.Video Or SearchResultsContentType.Vector}}, Nothing)
+        Assert.Equal({1009, 1010, 1013, 1019}, videoAndVector.Wait().MediaList.Select(Function(m) m.Id).OrderBy(Function(i) i))
+        Assert.Contains("search_parameters[words]=cats%20%26%20dogs", Global.EVROVAN.Utilities.RequestUrlHelper.GetSearchResultsUrl(New SearchRequest() With {.Words = "cats & dogs"}, SearchResultsColumns.All))
     End Sub
 
     <Fact>
@@ -188,9 +193,16 @@ Public Class PartnerServiceTests
     <Fact>
     Public Sub UserGalleriesChangeAndKeepTheirOrder()
         Dim sessionId = Login().SessionId
+        Dim names = Function() As IEnumerable(Of String)
+                        Dim galleries = Completed(Of GetUserGalleriesCompletedEventArgs)("GetUserGalleriesCompleted")
+                        _Service.GetUserGalleriesAsync(sessionId, Nothing)
+                        Return galleries.Wait().Galleries.Select(Function(g) g.Name)
+                    End Function
+        Assert.DoesNotContain("Sea & sun", names())
         Dim created = Completed(Of CreateUserGalleryCompletedEventArgs)("CreateUserGalleryCompleted")
-        _Service.CreateUserGalleryAsync(sessionId, "Rest tests", Nothing)
+        _Service.CreateUserGalleryAsync(sessionId, "Sea & sun", Nothing)
         Dim galleryId = created.Wait().GalleryId
+        Assert.Contains("Sea & sun", names())
         For Each mediaId In {1003, 1004, 1005}
             Dim added = Completed(Of AddToUserGalleryCompletedEventArgs)("AddToUserGalleryCompleted")
             _Service.AddToUserGalleryAsync(sessionId, mediaId, galleryId, Nothing)
@@ -218,9 +230,8 @@ Public Class PartnerServiceTests
         Dim deleted = Completed(Of DeleteUserGalleryCompletedEventArgs)("DeleteUserGalleryCompleted")
         _Service.DeleteUserGalleryAsync(sessionId, galleryId, Nothing)
         Assert.True(deleted.Wait().Result)
-        Dim galleries = Completed(Of GetUserGalleriesCompletedEventArgs)("GetUserGalleriesCompleted")
-        _Service.GetUserGalleriesAsync(sessionId, Nothing)
-        Assert.Equal({"Favourites", "To buy"}, galleries.Wait().Galleries.Select(Function(g) g.Name).Take(2))
+        Assert.Equal({"Favourites", "To buy"}, names().Take(2))
+        Assert.DoesNotContain("Sea & sun", names())
 
         Dim gone = Completed(Of AddToUserGalleryCompletedEventArgs)("AddToUserGalleryCompleted")
         _Service.AddToUserGalleryAsync(sessionId, 1001, galleryId, Nothing)
@@ -251,5 +262,15 @@ Public Class JsonParserTests
         Dim obj = parser.ParseIntoSingleObject("{""a"":[{""n"":""x,y""},{""n"":""z""}],""b"":{""c"":""d:e""}}")
         Assert.Equal({"x,y", "z"}, CType(obj("a"), IEnumerable(Of EVROVAN.Json.JsonObject)).Select(Function(o) o("n")))
         Assert.Equal("d:e", CType(obj("b"), EVROVAN.Json.JsonObject)("c"))
+    End Sub
+
+    <Fact>
+    Public Sub SpacesEscapesAndNestedObjectsInArrayElementsAreRead()
+        Dim obj = New JsonParser().ParseIntoSingleObject("{ ""a"": { ""b"": ""c"" }," & vbLf & " ""list"": [ {""id"": 1, ""cat"": {""id"": 2}} ], ""s"": ""say ""hi"", ok"" }")
+        Assert.Equal("c", CType(obj("a"), EVROVAN.Json.JsonObject)("b"))
+        Dim element = CType(obj("list"), IEnumerable(Of EVROVAN.Json.JsonObject)).Single()
+        Assert.Equal("1", element("id"))
+        Assert.Equal("2", CType(element("cat"), EVROVAN.Json.JsonObject)("id"))
+        Assert.Equal("say ""hi"", ok", obj("s"))
     End Sub
 End Class

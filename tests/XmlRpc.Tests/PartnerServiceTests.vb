@@ -109,6 +109,9 @@ Public Class PartnerServiceTests
         Assert.Equal(3, total)
         Assert.All(media, Sub(m) Assert.True(m.MediaTypeId = 1 AndAlso m.Thumbnail.Height > m.Thumbnail.Width))
 
+        Dim videoAndVector As New SearchRequest() With {.Filters = New SearchFilters() With {.ContentType = SearchResultsContentType.Video Or SearchResultsContentType.Vector}}
+        Assert.Equal({1009, 1010, 1013, 1019}, _Service.GetSearchResults(videoAndVector, total).Select(Function(m) m.Id).OrderBy(Function(i) i))
+
         Dim recent As New SearchRequest() With {.RepresentativeCategoryId = 1, .Filters = New SearchFilters() With {.Age = SearchResultsAge.OneMonth}}
         Assert.Equal({1001, 1002, 1003, 1019}, _Service.GetSearchResults(recent, total).Select(Function(m) m.Id).OrderBy(Function(i) i))
 
@@ -279,6 +282,31 @@ Public Class PartnerServiceTests
         Dim gone = Completion(Of DeleteUserGalleryCompletedEventArgs).On(_Service, "DeleteUserGalleryCompleted")
         _Service.DeleteUserGalleryAsync(sessionId, galleryId, Nothing)
         Assert.Equal("2401", gone.Wait().Error.Code)
+    End Sub
+
+    <Fact>
+    Public Sub ANetworkFailureIsReportedThroughTheCompletedEvents()
+        Dim url = Global.EVROVAN.My.MySettings.Default.XmlRpcUrl
+        Global.EVROVAN.My.MySettings.Default("XmlRpcUrl") = "http://127.0.0.1:1/Xmlrpc/rpc"
+        Dim unreachable As PartnerService
+        Try
+            unreachable = New PartnerService(StandInServer.ApiKey)
+        Finally
+            Global.EVROVAN.My.MySettings.Default("XmlRpcUrl") = url
+        End Try
+        Dim data = Completion(Of GetDataCompletedEventArgs).On(unreachable, "GetDataCompleted")
+        unreachable.GetDataAsync(Nothing)
+        Dim user = Completion(Of GetUserDataCompletedEventArgs).On(unreachable, "GetUserDataCompleted")
+        unreachable.GetUserDataAsync("session", Nothing)
+        Dim down = Completion(Of MoveDownMediaInUserGalleryCompletedEventArgs).On(unreachable, "MoveDownMediaInUserGalleryCompleted")
+        unreachable.MoveDownMediaInUserGalleryAsync("session", 1001, "", Nothing)
+        Dim top = Completion(Of MoveMediaToTopInUserGalleryCompletedEventArgs).On(unreachable, "MoveMediaToTopInUserGalleryCompleted")
+        unreachable.MoveMediaToTopInUserGalleryAsync("session", 1001, "", Nothing)
+        For Each e As Global.EVROVAN.Services.EventArgs.BaseCompletedEventArgs In {data.Wait(), user.Wait(), down.Wait(), top.Wait()}
+            Assert.False(e.Result)
+            Assert.Equal("", e.Error.Code)
+            Assert.NotEmpty(e.Error.Message)
+        Next
     End Sub
 
     <Fact>

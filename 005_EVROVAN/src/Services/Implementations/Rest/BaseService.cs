@@ -223,6 +223,7 @@ namespace EVROVAN.Services.Implementations.Rest
 					}
 				}
 			} catch (Exception ex) {
+				returnValue = new Error { Code = "", Message = webException.Message };
 			}
 
 			return returnValue;

@@ -216,6 +216,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 propertyValue = propertyValue.Substring(0, propertyValue.Length - 1);
             }
 
+            propertyValue = propertyValue.Trim();
 
 
             if (!String.IsNullOrEmpty(propertyValue))

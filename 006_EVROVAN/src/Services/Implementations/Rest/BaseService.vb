@@ -305,7 +305,8 @@ Public MustInherit Class BaseService
   End Function
 
   ''' <summary>
-  ''' Same rules as CreateException, so event args can carry Result False with Error Nothing.
+  ''' Like CreateException, but a response that is missing or unreadable, such as after a timeout,
+  ''' gives an Error with an empty Code and the web error's message.
   ''' </summary>
   Protected Function CreateErrorFromWebException(webException As Net.WebException) As [Error]
     Contract.Requires(Of ArgumentNullException)(webException IsNot Nothing, "webException must be not null!")
@@ -327,7 +328,8 @@ Public MustInherit Class BaseService
         errorResult = Mapper.Map(Of JsonObject, [Error])(errorJsonObject)
       End If
     Catch ex As Exception
-      'We can't get the content or deserialize it, so no Error is created
+      'We can't get the content or deserialize it, so the web error's own message is given
+      errorResult = New [Error]() With {.Code = "", .Message = webException.Message}
     End Try
 
     Return errorResult

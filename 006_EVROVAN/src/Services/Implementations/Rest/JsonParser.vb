@@ -225,6 +225,8 @@ Friend Class JsonParser
 
         End If
 
+        ' Whitespace inside the brackets is no element.
+        propertyValue = propertyValue.Trim()
         If Not String.IsNullOrEmpty(propertyValue) Then
 
             Do
