@@ -148,6 +148,11 @@ def colors(parent):
     return {'color%d' % c[0]: {'id': c[0], 'name': c[2]} for c in DATA['colors'] if c[1] == parent}
 
 
+def get_data():
+    return {'nb_media': len(MEDIA), 'languages': {
+        'lang%d' % l[0]: {'id': l[0], 'name': l[1]} for l in DATA['languages']}}
+
+
 def countries(lang):
     lang = language(lang)
     return [{'id': c[0], 'name': c[lang]} for c in DATA['countries']]
@@ -419,8 +424,7 @@ def xmlrpc_methods(base):
 
     return {
         'xmlrpc.test': guarded(lambda: ok('test')),
-        'xmlrpc.getData': guarded(lambda: {'nb_media': len(MEDIA), 'languages': {
-            'lang%d' % l[0]: {'id': l[0], 'name': l[1]} for l in DATA['languages']}}),
+        'xmlrpc.getData': guarded(get_data),
         'xmlrpc.getCategories1': guarded(lambda lang, parent: categories('categories1', lang, parent)),
         'xmlrpc.getCategories2': guarded(lambda lang, parent: categories('categories2', lang, parent)),
         'xmlrpc.getTags': guarded(tags),
@@ -469,8 +473,7 @@ def rest_call(path, q, base):
     if group_method == 'main/test':
         return {'test': 'SUCCESS'}
     if group_method == 'main/getData':
-        return {'nb_media': len(MEDIA), 'languages': {
-            'lang%d' % l[0]: {'id': l[0], 'name': l[1]} for l in DATA['languages']}}
+        return get_data()
     if group_method in ('search/getCategories1', 'search/getCategories2'):
         return categories('categories' + group_method[-1], lang, q.get('id'))
     if group_method == 'search/getTags':

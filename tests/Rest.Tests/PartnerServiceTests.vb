@@ -266,7 +266,7 @@ Public Class JsonParserTests
 
     <Fact>
     Public Sub SpacesEscapesAndNestedObjectsInArrayElementsAreRead()
-        Dim obj = New JsonParser().ParseIntoSingleObject("{ ""a"": { ""b"": ""c"" }," & vbLf & " ""list"": [ {""id"": 1, ""cat"": {""id"": 2}} ], ""s"": ""say ""hi"", ok"" }")
+        Dim obj = New JsonParser().ParseIntoSingleObject("{ ""a"": { ""b"": ""c"" }," & vbLf & " ""list"": [ {""id"": 1, ""cat"": {""id"": 2}} ], ""s"": ""say \""hi\"", ok"" }")
         Assert.Equal("c", CType(obj("a"), EVROVAN.Json.JsonObject)("b"))
         Dim element = CType(obj("list"), IEnumerable(Of EVROVAN.Json.JsonObject)).Single()
         Assert.Equal("1", element("id"))
