@@ -4,7 +4,6 @@ Imports System.Runtime.CompilerServices
 Imports System.Xml.Linq
 
 Imports CookComputing.XmlRpc
-Imports EVROVAN.Core
 Imports AutoMapper
 
 Namespace Extensions
@@ -50,10 +49,6 @@ Namespace Extensions
             Dim result = [default]
 
             If xmlStruct.ContainsKey(key) Then
-                Dim numberFormatInfo = New NumberFormatInfo() With {
-                    .NumberDecimalSeparator = "."
-                }
-
                 ' A Nothing value is treated the same as a missing key.
                 If xmlStruct(key) IsNot Nothing Then
                     ' Strings are parsed with the current culture, so "1.5" may fail or misread
@@ -80,10 +75,6 @@ Namespace Extensions
             Dim result = [default]
 
             If xmlStruct.ContainsKey(key) Then
-                Dim numberFormatInfo = New NumberFormatInfo() With {
-                    .NumberDecimalSeparator = "."
-                }
-
                 If xmlStruct(key) IsNot Nothing Then
                     ' formatProvider decides how string values parse; with
                     ' CultureInfo.InvariantCulture, "1.5" gives 1.5.
@@ -110,10 +101,6 @@ Namespace Extensions
             Dim result = [default]
 
             If xmlStruct.ContainsKey(key) Then
-                Dim numberFormatInfo = New NumberFormatInfo() With {
-                    .NumberDecimalSeparator = "."
-                }
-
                 If xmlStruct(key) IsNot Nothing Then
                     result = Convert.ToDouble(xmlStruct(key))
                 Else
@@ -136,10 +123,6 @@ Namespace Extensions
             Dim result = [default]
 
             If xmlStruct.ContainsKey(key) Then
-                Dim numberFormatInfo = New NumberFormatInfo() With {
-                    .NumberDecimalSeparator = "."
-                }
-
                 If xmlStruct(key) IsNot Nothing Then
                     ' Conversion errors are not caught here and reach the caller.
                     result = Convert.ToDouble(xmlStruct(key), formatProvider)

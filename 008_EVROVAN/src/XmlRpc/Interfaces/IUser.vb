@@ -1,5 +1,4 @@
 Imports CookComputing.XmlRpc
-Imports EVROVAN.XmlRpc.Contracts
 
 Namespace XmlRpc.Interfaces
     ''' <summary>
@@ -179,7 +178,7 @@ Namespace XmlRpc.Interfaces
         ''' end_date as trailing parameters, so the server receives seven values instead of five.
         ''' </summary>
         <XmlRpcMethod("xmlrpc.getUserAdvancedStats")> _
-        Function GetUserAdvancedStats2(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String) As XmlRpcStruct
+        Function GetUserAdvancedStatsByDates(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String) As XmlRpcStruct
         ''' <summary>
         ''' This Begin form sends the five-value request, like GetUserAdvancedStats.
         ''' </summary>
@@ -190,11 +189,11 @@ Namespace XmlRpc.Interfaces
         ''' easy_date_period.
         ''' </summary>
         <XmlRpcBegin("xmlrpc.getUserAdvancedStats")> _
-        Function BeginGetUserAdvancedStats2(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String, acb As AsyncCallback) As IAsyncResult
+        Function BeginGetUserAdvancedStatsByDates(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String, acb As AsyncCallback) As IAsyncResult
         <XmlRpcBegin("xmlrpc.getUserAdvancedStats")> _
         Function BeginGetUserAdvancedStats(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, acb As AsyncCallback, state As Object) As IAsyncResult
         <XmlRpcBegin("xmlrpc.getUserAdvancedStats")> _
-        Function BeginGetUserAdvancedStats2(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String, acb As AsyncCallback, state As Object) As IAsyncResult
+        Function BeginGetUserAdvancedStatsByDates(apiKey As Authentication, sessionId As String, type As String, time_range As String, easy_date_period As String, start_date As String, end_date As String, acb As AsyncCallback, state As Object) As IAsyncResult
         ''' <summary>
         ''' One End method serves all four Begin overloads, because both request forms return the
         ''' same struct.

@@ -100,7 +100,7 @@ Namespace Services.Implementations.XmlRpc
             ' Generates a proxy class at runtime from the XML-RPC attributes declared on T.
             Dim client As T = XmlRpcProxyGen.Create(Of T)()
             DirectCast(client, IXmlRpcProxy).Url = My.Settings.XmlRpcUrl
-            Return CTypeDynamic(Of T)(client)
+            Return client
         End Function
 
         Protected Sub ManageException(ByVal ex As Exception)
@@ -116,8 +116,7 @@ Namespace Services.Implementations.XmlRpc
         Protected Function CreateException(ByVal rpcException As XmlRpcFaultException) As TelrolinException
             Contract.Requires(Of ArgumentNullException)(rpcException IsNot Nothing, "rpcException must be not null!")
 
-            Dim mappedException = Mapper.Map(Of XmlRpcFaultException, TelrolinException)(rpcException)
-            Return mappedException
+            Return Mapper.Map(Of XmlRpcFaultException, TelrolinException)(rpcException)
         End Function
 #End Region
 
@@ -146,7 +145,7 @@ Namespace Services.Implementations.XmlRpc
             Try
                 ' A fault raised while starting the call is reported through TestCompleted on the
                 ' calling thread. Any other exception propagates to the caller.
-                Dim asr As IAsyncResult = SearchProxy.BeginTest(Authentication, AddressOf TestCallBack, userState)
+                SearchProxy.BeginTest(Authentication, AddressOf TestCallBack, userState)
 
             Catch excp As Exception
                 If TypeOf excp Is XmlRpcFaultException Then

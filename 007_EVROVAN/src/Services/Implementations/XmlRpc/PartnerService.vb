@@ -117,8 +117,8 @@ Namespace Services.Implementations.XmlRpc
             Try
                 ' The End call throws here if the service returned a fault, so the fault is
                 ' handled by the Catch below.
-                Dim strukt = proxy.EndGetCategories1(asr)
-                Dim categories = Mapper.Map(Of XmlRpcStruct, IEnumerable(Of Entities.Category))(strukt)
+                Dim response = proxy.EndGetCategories1(asr)
+                Dim categories = Mapper.Map(Of XmlRpcStruct, IEnumerable(Of Entities.Category))(response)
 
                 ' The result is cached before the event is raised, so a handler that requests the
                 ' same language and parent again is served from the cache. The key uses the parent
@@ -280,8 +280,8 @@ Namespace Services.Implementations.XmlRpc
             Dim state = CType(xasr.AsyncState, Tuple(Of Integer, Integer, Object))
 
             Try
-                Dim strukt = proxy.EndGetCategories2(asr)
-                Dim categories = Mapper.Map(Of XmlRpcStruct, IEnumerable(Of Entities.Category))(strukt)
+                Dim response = proxy.EndGetCategories2(asr)
+                Dim categories = Mapper.Map(Of XmlRpcStruct, IEnumerable(Of Entities.Category))(response)
 
                 ' The result is cached before the event is raised, so a handler that asks again is
                 ' served from the cache.

@@ -428,10 +428,10 @@ Namespace Services.Implementations.XmlRpc
                             ' Day keys are split on '-' as year, month, day. A key with three
                             ' parts such as "Y-M-D" gives Year from part 0, Month from part 1 and
                             ' Day from part 2.
-                            Dim keyelem() As String = key.Split("-"c)
-                            If (keyelem.Count > 2) Then
+                            Dim keyParts() As String = key.Split("-"c)
+                            If (keyParts.Count > 2) Then
                                 Try
-                                    detail = New Entities.UserAdvancedStatsDayDetail() With {.Day = CInt(keyelem(2)), .Month = CInt(keyelem(1)), .Year = CInt(keyelem(0))}
+                                    detail = New Entities.UserAdvancedStatsDayDetail() With {.Day = CInt(keyParts(2)), .Month = CInt(keyParts(1)), .Year = CInt(keyParts(0))}
                                 Catch ex As Exception
                                     detail = Nothing
                                 End Try
@@ -441,10 +441,10 @@ Namespace Services.Implementations.XmlRpc
                         Case Entities.UserStatsTimeRange.Month
                             ' Month keys are split on a space. The first part is kept as text for
                             ' Month, and only the second part must be numeric, for Year.
-                            Dim keyelem() As String = key.Split(" "c)
-                            If keyelem.Count > 1 Then
+                            Dim keyParts() As String = key.Split(" "c)
+                            If keyParts.Count > 1 Then
                                 Try
-                                    detail = New Entities.UserAdvancedStatsMonthDetail() With {.Month = keyelem(0), .Year = CInt(keyelem(1))}
+                                    detail = New Entities.UserAdvancedStatsMonthDetail() With {.Month = keyParts(0), .Year = CInt(keyParts(1))}
                                 Catch ex As Exception
                                     detail = Nothing
                                 End Try
@@ -452,10 +452,10 @@ Namespace Services.Implementations.XmlRpc
                         Case Entities.UserStatsTimeRange.Quarter
                             ' Quarter keys are split on '-' as year, then quarter. For example,
                             ' "2020-3" gives Year 2020 and Quarter 3.
-                            Dim keyelem() As String = key.Split("-"c)
-                            If keyelem.Count > 1 Then
+                            Dim keyParts() As String = key.Split("-"c)
+                            If keyParts.Count > 1 Then
                                 Try
-                                    detail = New Entities.UserAdvancedStatsQuarterDetail() With {.Quarter = CInt(keyelem(1)), .Year = CInt(keyelem(0))}
+                                    detail = New Entities.UserAdvancedStatsQuarterDetail() With {.Quarter = CInt(keyParts(1)), .Year = CInt(keyParts(0))}
                                 Catch ex As Exception
                                     detail = Nothing
                                 End Try
@@ -471,10 +471,10 @@ Namespace Services.Implementations.XmlRpc
                         Case Entities.UserStatsTimeRange.Week
                             ' Week keys follow the quarter layout: year, '-', week number. For
                             ' example, "2020-12" gives Year 2020 and Week 12.
-                            Dim keyelem() As String = key.Split("-"c)
-                            If keyelem.Count > 1 Then
+                            Dim keyParts() As String = key.Split("-"c)
+                            If keyParts.Count > 1 Then
                                 Try
-                                    detail = New Entities.UserAdvancedStatsWeekDetail() With {.Week = CInt(keyelem(1)), .Year = CInt(keyelem(0))}
+                                    detail = New Entities.UserAdvancedStatsWeekDetail() With {.Week = CInt(keyParts(1)), .Year = CInt(keyParts(0))}
                                 Catch ex As Exception
                                     detail = Nothing
                                 End Try

@@ -188,9 +188,9 @@ Partial Public Class PartnerService
             ' A missing parent becomes 0, so GetColors() and GetColors(0) share one cache entry.
             ' GetColorsAsync(userState) uses that entry too. For example, GetColors(Nothing)
             ' queries and caches with 0, and GetColors(5) with 5.
-            Dim paramColorParantId = If(idColorParent.HasValue, idColorParent.Value, 0)
+            Dim colorParentId = If(idColorParent.HasValue, idColorParent.Value, 0)
 
-            color = ExecuteQuery(Of IEnumerable(Of Color))("GetColors", Function() CType(SearchProxy.GetColors(Authentication, paramColorParantId)("colors"), XmlRpcStruct), Authentication, paramColorParantId)
+            color = ExecuteQuery(Of IEnumerable(Of Color))("GetColors", Function() CType(SearchProxy.GetColors(Authentication, colorParentId)("colors"), XmlRpcStruct), Authentication, colorParentId)
 
         Catch ex As Exception
             ManageException(ex)

@@ -92,7 +92,7 @@ Namespace Services.Implementations.XmlRpc
         ''' <remarks>required access level 1 (“my space”)</remarks>
         Public Function AddToUserGallery(ByVal sessionId As String, ByVal mediaId As Integer, ByVal galleryId As String) As Boolean Implements IPartnerService.AddToUserGallery
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(sessionId), "SessionId must be not null.")
-            Dim valret As Boolean = False
+            Dim success As Boolean = False
             Try
                 ' The session id is sent both as the PHPSESSID cookie and as a call argument. The
                 ' cookie is added again on every call.
@@ -104,7 +104,7 @@ Namespace Services.Implementations.XmlRpc
                 If result.ContainsKey("addtousergallery") Then
                     Dim status As String = result.Item("addtousergallery").ToString()
                     If String.Compare(status, "SUCCESS", True) = 0 Then
-                        valret = True
+                        success = True
                     End If
                 End If
             Catch ex As Exception
@@ -120,7 +120,7 @@ Namespace Services.Implementations.XmlRpc
                 ' method returns False.
                 ManageException(ex)
             End Try
-            Return valret
+            Return success
         End Function
 
 
@@ -208,14 +208,14 @@ Namespace Services.Implementations.XmlRpc
         ''' <remarks>required access level 1 (“my space”)</remarks>
         Public Function RemoveFromUserGallery(ByVal sessionId As String, ByVal mediaId As Integer, ByVal galleryId As String) As Boolean Implements IPartnerService.RemoveFromUserGallery
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(sessionId), "SessionId must be not null.")
-            Dim valret As Boolean = False
+            Dim success As Boolean = False
             Try
                 UserProxy.CookieContainer.Add(New Cookie("PHPSESSID", sessionId, "/", ".telrolin.com"))
                 Dim result As XmlRpcStruct = UserProxy.RemoveFromUserGallery(Authentication, sessionId, mediaId, If(galleryId Is Nothing, String.Empty, galleryId))
                 If result.ContainsKey("removefromusergallery") Then
                     Dim status As String = result.Item("removefromusergallery").ToString()
                     If String.Compare(status, "SUCCESS", True) = 0 Then
-                        valret = True
+                        success = True
                     End If
                 End If
             Catch ex As Exception
@@ -226,7 +226,7 @@ Namespace Services.Implementations.XmlRpc
                 End If
                 ManageException(ex)
             End Try
-            Return valret
+            Return success
         End Function
         ''' <summary>
         ''' This method mirrors AddToUserGalleryAsync. Only a fault raised while starting the call
@@ -298,14 +298,14 @@ Namespace Services.Implementations.XmlRpc
                                              ByVal range As UserStatsTimeRange, _
                                              ByVal period As UserStatsDatePeriod) As UserAdvancedStats Implements IPartnerService.GetUserAdvancedStats
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(sessionId), "SessionId must be not null.")
-            Dim valret As UserAdvancedStats = Nothing
+            Dim success As UserAdvancedStats = Nothing
             Try
                 ' The cache key covers the method name and every argument, including
                 ' Authentication and the session id, so different sessions never share an entry.
                 ' This overload fills the period slot and leaves both date slots as Nothing. A
                 ' Nothing result counts as a miss and triggers a fresh call.
-                valret = GetResultFromCache(Of UserAdvancedStats)("GetUserAdvancedStats", Authentication, sessionId, type, range, period, Nothing, Nothing)
-                If valret Is Nothing Then
+                success = GetResultFromCache(Of UserAdvancedStats)("GetUserAdvancedStats", Authentication, sessionId, type, range, period, Nothing, Nothing)
+                If success Is Nothing Then
                     UserProxy.CookieContainer.Add(New Cookie("PHPSESSID", sessionId, "/", ".telrolin.com"))
                     Dim result As XmlRpcStruct
                     ' The enum values are turned into the strings the service expects before they
@@ -313,10 +313,10 @@ Namespace Services.Implementations.XmlRpc
                     result = UserProxy.GetUserAdvancedStats(Authentication, sessionId, UserStatsTypes.GetTypeString(type), UserStatsTimeRanges.GetString(range), UserStatsDatePeriods.GetString(period))
                     ' The mapper receives type and range along with the raw struct, because the
                     ' shape of the result depends on them.
-                    valret = Mapper.Map(Of Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange)(result, type, range))
+                    success = Mapper.Map(Of Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange)(result, type, range))
                     ' A result is stored only after the call and the mapping both succeed. Any
                     ' exception skips the cache, so failures are never cached.
-                    SetResultInCache("GetUserAdvancedStats", valret, Authentication, sessionId, type, range, period, Nothing, Nothing)
+                    SetResultInCache("GetUserAdvancedStats", success, Authentication, sessionId, type, range, period, Nothing, Nothing)
                 End If
             Catch ex As Exception
                 If TypeOf ex Is XmlRpcIllFormedXmlException Then
@@ -326,7 +326,7 @@ Namespace Services.Implementations.XmlRpc
                 End If
                 ManageException(ex)
             End Try
-            Return valret
+            Return success
         End Function
 
         ''' <summary>
@@ -348,13 +348,13 @@ Namespace Services.Implementations.XmlRpc
             Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(sessionId), "SessionId must be not null.")
             ' Equal dates are allowed and ask for a single day.
             Contract.Requires(Of ArgumentException)(startDate <= endDate, "StartDate must be less than End Date.")
-            Dim valret As UserAdvancedStats = Nothing
+            Dim success As UserAdvancedStats = Nothing
             Try
                 ' Both overloads use the same cache name, "GetUserAdvancedStats". This one leaves
                 ' the period slot as Nothing and fills the dates, which keeps its entries apart
                 ' from the period-based overload.
-                valret = GetResultFromCache(Of UserAdvancedStats)("GetUserAdvancedStats", Authentication, sessionId, type, range, Nothing, startDate, endDate)
-                If valret Is Nothing Then
+                success = GetResultFromCache(Of UserAdvancedStats)("GetUserAdvancedStats", Authentication, sessionId, type, range, Nothing, startDate, endDate)
+                If success Is Nothing Then
                     UserProxy.CookieContainer.Add(New Cookie("PHPSESSID", sessionId, "/", ".telrolin.com"))
                     Dim result As XmlRpcStruct
                     ' Only the calendar date is sent, in year-month-day form, and any time of day
@@ -364,11 +364,11 @@ Namespace Services.Implementations.XmlRpc
 
                     ' The period argument is sent as an empty string here, because the explicit
                     ' start and end dates set the bounds.
-                    result = UserProxy.GetUserAdvancedStats2(Authentication, sessionId, UserStatsTypes.GetTypeString(type), UserStatsTimeRanges.GetString(range), String.Empty, start, [end])
-                    valret = Mapper.Map(Of Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange)(result, type, range))
+                    result = UserProxy.GetUserAdvancedStatsByDates(Authentication, sessionId, UserStatsTypes.GetTypeString(type), UserStatsTimeRanges.GetString(range), String.Empty, start, [end])
+                    success = Mapper.Map(Of Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of XmlRpcStruct, UserStatsType, UserStatsTimeRange)(result, type, range))
                     ' The cache entry is stored with the full Date values passed in, not the
                     ' formatted strings.
-                    SetResultInCache("GetUserAdvancedStats", valret, Authentication, sessionId, type, range, Nothing, startDate, endDate)
+                    SetResultInCache("GetUserAdvancedStats", success, Authentication, sessionId, type, range, Nothing, startDate, endDate)
                 End If
             Catch ex As Exception
                 If TypeOf ex Is XmlRpcIllFormedXmlException Then
@@ -378,7 +378,7 @@ Namespace Services.Implementations.XmlRpc
                 End If
                 ManageException(ex)
             End Try
-            Return valret
+            Return success
         End Function
 
 #End Region

@@ -5,11 +5,7 @@ Imports EVROVAN.Entities
 Imports EVROVAN.Services.Interfaces
 Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.Exceptions
-Imports EVROVAN.Enumerations
 Imports EVROVAN.XmlRpc.Interfaces
-Imports builder = EVROVAN.Utils.Builders
-Imports EVROVAN.Utils.Validators
-Imports EVROVAN.Utils.Security
 
 
 

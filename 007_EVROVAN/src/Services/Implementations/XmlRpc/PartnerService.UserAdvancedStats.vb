@@ -2,7 +2,6 @@ Imports System.Diagnostics.Contracts
 Imports AutoMapper
 Imports CookComputing.XmlRpc
 Imports EVROVAN.Entities
-Imports EVROVAN.Entities.Extensions
 Imports EVROVAN.Exceptions
 Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.Services.Interfaces
@@ -97,7 +96,7 @@ Partial Public Class PartnerService
                 Dim edate As String = endDate.ToString("yyyy-MM-dd")
                 UserProxy.CookieContainer.Add(New Net.Cookie("PHPSESSID", sessionId, "/", ".telrolin.com"))
                 ' The period is sent as an empty string because the date range replaces it.
-                UserProxy.BeginGetUserAdvancedStats2(Authentication, sessionId, UserStatsTypes.GetTypeString(type),
+                UserProxy.BeginGetUserAdvancedStatsByDates(Authentication, sessionId, UserStatsTypes.GetTypeString(type),
                                                      UserStatsTimeRanges.GetString(range), String.Empty, sdate, edate,
                                                      AddressOf GetUserAdvancedStatsCallBack,
                                                      (New Tuple(Of String, UserStatsType, UserStatsTimeRange, UserStatsDatePeriod?, DateTime?, DateTime?, Object)(

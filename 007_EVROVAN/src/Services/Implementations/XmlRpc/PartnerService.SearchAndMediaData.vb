@@ -6,7 +6,6 @@ Imports EVROVAN.Extensions
 Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.XmlRpc.Interfaces
 Imports EVROVAN.Services.Interfaces
-Imports EVROVAN.Services.Extensions
 
 Namespace Services.Implementations.XmlRpc
 Partial Public Class PartnerService
@@ -51,21 +50,21 @@ Partial Public Class PartnerService
     ''' <summary>
     ''' The default columns value must stay equal to the one passed by the shorter async overload.
     ''' </summary>
-    Public Function GetSearchResults(request As SearchRequest, ByRef numberOfResults As Integer, Optional columns As SearchResultsColumns = 1275884031, Optional useCache As Boolean = False) As IEnumerable(Of Media) Implements IPartnerService.GetSearchResults
+    Public Function GetSearchResults(request As SearchRequest, ByRef numberOfResults As Integer, Optional columns As SearchResultsColumns = SearchResultsColumns.Base, Optional useCache As Boolean = False) As IEnumerable(Of Media) Implements IPartnerService.GetSearchResults
         Contract.Requires(Of ArgumentNullException)(request IsNot Nothing, "request must be not null!")
 
         Dim result As IEnumerable(Of Media) = Nothing
-        Dim cachedResutls As Tuple(Of IEnumerable(Of Media), Integer)
+        Dim cachedResults As Tuple(Of IEnumerable(Of Media), Integer)
         Try
             If useCache Then
                 ' The cache key is the method name plus request and columns. The async overload
                 ' reads and writes the same key, so both paths share entries.
-                cachedResutls = Me.GetResultFromCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", request, columns)
+                cachedResults = Me.GetResultFromCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", request, columns)
                 ' A miss returns Nothing. A hit whose media list is Nothing also falls through to
                 ' a fresh query.
-                If (cachedResutls IsNot Nothing) Then
-                    result = cachedResutls.Item1
-                    numberOfResults = cachedResutls.Item2
+                If (cachedResults IsNot Nothing) Then
+                    result = cachedResults.Item1
+                    numberOfResults = cachedResults.Item2
                 End If
             End If
             If (result Is Nothing) Then
@@ -92,7 +91,7 @@ Partial Public Class PartnerService
         Contract.Requires(Of ArgumentNullException)(request IsNot Nothing, "request must be not null!")
 
         ' This keeps the same default columns as the blocking GetSearchResults.
-        GetSearchResultsAsync(request, CType(1275884031, SearchResultsColumns), userState, useCache)
+        GetSearchResultsAsync(request, SearchResultsColumns.Base, userState, useCache)
     End Sub
 
     Public Sub GetSearchResultsAsync(request As SearchRequest, columns As SearchResultsColumns, userState As Object, Optional useCache As Boolean = False) Implements IPartnerService.GetSearchResultsAsync
@@ -105,10 +104,10 @@ Partial Public Class PartnerService
             ' Cache hits overwrite this. -1 matches the value used when nb_results is absent.
             numOfResults = -1
             If useCache Then
-                Dim rslt = Me.GetResultFromCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", request, columns)
-                If rslt IsNot Nothing Then
-                    mediaList = rslt.Item1
-                    numOfResults = rslt.Item2
+                Dim cachedResult = Me.GetResultFromCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", request, columns)
+                If cachedResult IsNot Nothing Then
+                    mediaList = cachedResult.Item1
+                    numOfResults = cachedResult.Item2
                 End If
             End If
             If mediaList Is Nothing Then
@@ -139,12 +138,12 @@ Partial Public Class PartnerService
         Dim state = DirectCast(result.AsyncState, Tuple(Of SearchRequest, SearchResultsColumns, Object))
         Try
             Dim response = searchClient.EndGetSearchResults(asr)
-            Dim numbersOfReesult = response.GetValueOrDefault("nb_results", -1)
+            Dim numberOfResults = response.GetValueOrDefault("nb_results", -1)
             Dim medias = Mapper.Map(Of XmlRpcStruct(), IEnumerable(Of Media))(response.Values.OfType(Of XmlRpcStruct).ToArray)
             ' The cache is filled before the event is raised, so handlers that search again can
             ' hit it.
-            Me.SetResultInCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", New Tuple(Of IEnumerable(Of Media), Integer)(medias, numbersOfReesult), state.Item1, state.Item2)
-            OnGetSearchResultsCompleted(New GetSearchResultsCompletedEventArgs() With {.Error = Nothing, .Result = True, .MediaList = medias, .NumberOfResults = numbersOfReesult, .UserState = state.Item3})
+            Me.SetResultInCache(Of Tuple(Of IEnumerable(Of Media), Integer))("GetSearchResults", New Tuple(Of IEnumerable(Of Media), Integer)(medias, numberOfResults), state.Item1, state.Item2)
+            OnGetSearchResultsCompleted(New GetSearchResultsCompletedEventArgs() With {.Error = Nothing, .Result = True, .MediaList = medias, .NumberOfResults = numberOfResults, .UserState = state.Item3})
         Catch ex As Exception
             If TypeOf ex Is XmlRpcFaultException Then
                 Dim xmlRpcException As XmlRpcFaultException = ex

@@ -3,7 +3,6 @@ Imports EVROVAN.Services.Interfaces
 Imports EVROVAN.Exceptions
 Imports EVROVAN.Entities
 
-Imports EVROVAN.XmlRpc.Structures
 Imports EVROVAN.XmlRpc.Interfaces
 Imports CookComputing.XmlRpc
 Imports System.Net

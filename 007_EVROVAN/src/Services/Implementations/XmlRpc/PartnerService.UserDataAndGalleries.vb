@@ -3,7 +3,6 @@ Imports EVROVAN.Entities
 Imports EVROVAN.Exceptions
 Imports EVROVAN.Services.EventArgs
 Imports CookComputing.XmlRpc
-Imports EVROVAN.Tools
 Imports EVROVAN.Services.Interfaces
 Imports System.Diagnostics.Contracts
 Imports AutoMapper
