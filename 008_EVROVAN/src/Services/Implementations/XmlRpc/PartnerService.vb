@@ -219,7 +219,7 @@ Namespace Services.Implementations.XmlRpc
     ''' reach callers until they are rebuilt. Calls made through IPartnerService use the interface's
     ''' declared defaults, not these, so the two must be kept in step.
     ''' </summary>
-    Public Function GetSearchResults(request As SearchRequest, ByRef numberOfResults As Integer, Optional columns As SearchResultsColumns = CType(1275884031, SearchResultsColumns), Optional useCache As Boolean = False) As IEnumerable(Of Media) Implements IPartnerService.GetSearchResults
+    Public Function GetSearchResults(request As SearchRequest, ByRef numberOfResults As Integer, Optional columns As SearchResultsColumns = SearchResultsColumns.Base, Optional useCache As Boolean = False) As IEnumerable(Of Media) Implements IPartnerService.GetSearchResults
     End Function
 
     Public Sub GetSearchResultsAsync(request As SearchRequest, userState As Object, Optional useCache As Boolean = False) Implements IPartnerService.GetSearchResultsAsync
