@@ -1,4 +1,3 @@
-Imports EVROVAN.Core
 Imports System.Collections.Generic
 
 Namespace Utilities
@@ -11,7 +10,7 @@ Namespace Utilities
 		' Private variables
 		'--------------------------------------------------------------------------------------------------------------------------
 
-		Private Shared _Subsitutes As Dictionary(Of String, String)
+		Private Shared _Substitutes As Dictionary(Of String, String)
 
 		'--------------------------------------------------------------------------------------------------------------------------
 		' Constructors
@@ -19,15 +18,15 @@ Namespace Utilities
 
 		Shared Sub New()
 
-			_Subsitutes = New Dictionary(Of String, String)()
+			_Substitutes = New Dictionary(Of String, String)()
 
 			' Order matters: the bare "\" removal must apply last, or it strips backslashes before
 			' these two pairs can turn them back into quotes.
-			_Subsitutes.Add("=\", "=""")
-			_Subsitutes.Add("\ ", """ ")
+			_Substitutes.Add("=\", "=""")
+			_Substitutes.Add("\ ", """ ")
 			' Example: =\x\ y becomes ="x" y after the first two pairs, leaving no backslash for
 			' this one.
-			_Subsitutes.Add("\", "")
+			_Substitutes.Add("\", "")
 		End Sub
 
 		''' <summary>
@@ -43,11 +42,11 @@ Namespace Utilities
 			' Nothing is returned unchanged rather than failing in Replace.
 			If html Is Nothing Then Return html
 
-			Dim subsitute As String
+			Dim substitute As String
 
-			For Each subsitute In _Subsitutes.Keys
+			For Each substitute In _Substitutes.Keys
 				' Each pass works on the previous pass's output, so replacements chain.
-				html = html.Replace(subsitute, _Subsitutes(subsitute))
+				html = html.Replace(substitute, _Substitutes(substitute))
 			Next
 
 			Return html

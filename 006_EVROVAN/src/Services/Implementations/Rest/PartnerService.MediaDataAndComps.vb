@@ -1,5 +1,4 @@
 Imports EVROVAN.Entities
-Imports EVROVAN.Interfaces
 Imports EVROVAN.Json
 Imports EVROVAN.Services.Interfaces
 Imports EVROVAN.Services.EventArgs

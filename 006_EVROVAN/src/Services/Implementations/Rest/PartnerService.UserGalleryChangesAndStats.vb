@@ -2,7 +2,6 @@ Imports EVROVAN.Entities
 Imports EVROVAN.Json
 Imports EVROVAN.Utilities
 Imports AutoMapper
-Imports EVROVAN.Entities.Models
 Imports EVROVAN.Services.Interfaces
 Imports EVROVAN.Services.EventArgs
 
@@ -38,7 +37,7 @@ Partial Public Class PartnerService
     End Sub
 
     Private Sub AddToUserGalleryAsyncCallback(ByVal responseString As String, ByVal ex As Exception, ByVal stateObject As Object)
-        Dim tup As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
+        Dim state As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
         If ex Is Nothing Then
             Dim json = _JsonParser.ParseIntoSingleObject(responseString)
             Dim e As AddToUserGalleryCompletedEventArgs
@@ -47,11 +46,11 @@ Partial Public Class PartnerService
             If json.ContainsKey("addtousergallery") Then
                 e = New AddToUserGalleryCompletedEventArgs() With {
                     .Error = Nothing,
-                    .SessionId = tup.Item1,
-                    .UserState = tup.Item4,
+                    .SessionId = state.Item1,
+                    .UserState = state.Item4,
                     .Result = (String.Compare(json.GetValue(Of String)("addtousergallery", Nothing), "success", StringComparison.InvariantCultureIgnoreCase) = 0),
-                    .GalleryId = tup.Item3,
-                    .MediaId = tup.Item2
+                    .GalleryId = state.Item3,
+                    .MediaId = state.Item2
                 }
             Else
                 ' A response without the expected key is reported as an error with an empty code
@@ -61,18 +60,18 @@ Partial Public Class PartnerService
                             .Code = "",
                             .Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                    .SessionId = tup.Item1,
-                    .UserState = tup.Item4,
+                    .SessionId = state.Item1,
+                    .UserState = state.Item4,
                     .Result = False,
-                    .GalleryId = tup.Item3,
-                    .MediaId = tup.Item2
+                    .GalleryId = state.Item3,
+                    .MediaId = state.Item2
                 }
             End If
 
             OnAddToUserGalleryCompleted(e)
         ElseIf TypeOf (ex) Is System.Net.WebException Then
             Dim wex = CType(ex, System.Net.WebException)
-            OnAddToUserGalleryCompleted(New AddToUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = tup.Item1, .UserState = tup.Item4, .Result = False, .GalleryId = tup.Item3, .MediaId = tup.Item2})
+            OnAddToUserGalleryCompleted(New AddToUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = state.Item1, .UserState = state.Item4, .Result = False, .GalleryId = state.Item3, .MediaId = state.Item2})
         Else
             ' Exceptions other than WebException are rethrown from the callback and no completed
             ' event is raised for them.
@@ -106,7 +105,7 @@ Partial Public Class PartnerService
     End Sub
 
     Private Sub RemoveFromUserGalleryAsyncCallback(ByVal responseString As String, ByVal ex As Exception, ByVal stateObject As Object)
-        Dim tup As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
+        Dim state As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
         If ex Is Nothing Then
             Dim json = _JsonParser.ParseIntoSingleObject(responseString)
             Dim e As RemoveFromUserGalleryCompletedEventArgs
@@ -115,11 +114,11 @@ Partial Public Class PartnerService
             If json.ContainsKey("removefromusergallery") Then
                 e = New RemoveFromUserGalleryCompletedEventArgs() With {
                     .Error = Nothing,
-                    .SessionId = tup.Item1,
-                    .UserState = tup.Item4,
+                    .SessionId = state.Item1,
+                    .UserState = state.Item4,
                     .Result = (String.Compare(json.GetValue(Of String)("removefromusergallery", Nothing), "success", StringComparison.InvariantCultureIgnoreCase) = 0),
-                    .GalleryId = tup.Item3,
-                    .MediaId = tup.Item2
+                    .GalleryId = state.Item3,
+                    .MediaId = state.Item2
                 }
             Else
                 ' A response without the expected key is reported as an error with an empty code
@@ -129,18 +128,18 @@ Partial Public Class PartnerService
                             .Code = "",
                             .Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                    .SessionId = tup.Item1,
-                    .UserState = tup.Item4,
+                    .SessionId = state.Item1,
+                    .UserState = state.Item4,
                     .Result = False,
-                    .GalleryId = tup.Item3,
-                    .MediaId = tup.Item2
+                    .GalleryId = state.Item3,
+                    .MediaId = state.Item2
                 }
             End If
 
             OnRemoveFromUserGalleryCompleted(e)
         ElseIf TypeOf (ex) Is System.Net.WebException Then
             Dim wex = CType(ex, System.Net.WebException)
-            OnRemoveFromUserGalleryCompleted(New RemoveFromUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = tup.Item1, .UserState = tup.Item4, .Result = False, .GalleryId = tup.Item3, .MediaId = tup.Item2})
+            OnRemoveFromUserGalleryCompleted(New RemoveFromUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = state.Item1, .UserState = state.Item4, .Result = False, .GalleryId = state.Item3, .MediaId = state.Item2})
         Else
             Throw ex
         End If
@@ -219,27 +218,27 @@ Partial Public Class PartnerService
         ' Item1 is the session id, Item2 the type, Item3 the range, Item4 the period, Item5 the
         ' start date, Item6 the end date and Item7 the user state, matching the tuple built in the
         ' request method.
-        Dim tup As Tuple(Of String, UserStatsType, UserStatsTimeRange, UserStatsDatePeriod?, DateTime?, DateTime?, Object) = CType(stateObject, Tuple(Of String, UserStatsType, UserStatsTimeRange, UserStatsDatePeriod?, DateTime?, DateTime?, Object))
+        Dim state As Tuple(Of String, UserStatsType, UserStatsTimeRange, UserStatsDatePeriod?, DateTime?, DateTime?, Object) = CType(stateObject, Tuple(Of String, UserStatsType, UserStatsTimeRange, UserStatsDatePeriod?, DateTime?, DateTime?, Object))
         If ex Is Nothing Then
             Dim json = _JsonParser.ParseIntoSingleObject(responseString)
             ' The mapping takes the stat type and time range along with the JSON, so the same
             ' response can map differently depending on what was asked for.
-            Dim map = Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(json, tup.Item2, tup.Item3))
+            Dim map = Mapper.Map(Of Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange), UserAdvancedStats)(New Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange)(json, state.Item2, state.Item3))
 
             ' This URL must be built from the same arguments as the lookup in the calling method.
             ' If the two differ, entries are written under a key that is never read.
-            SetResultInCache(Of UserAdvancedStats)("GetUserAdvancedStats", RequestUrlHelper.GetUserAdvancedStatsUrl(tup.Item2, tup.Item3, tup.Item4, tup.Item5, tup.Item6), tup.Item1, map)
+            SetResultInCache(Of UserAdvancedStats)("GetUserAdvancedStats", RequestUrlHelper.GetUserAdvancedStatsUrl(state.Item2, state.Item3, state.Item4, state.Item5, state.Item6), state.Item1, map)
 
             Dim e = New GetUserAdvancedStatsCompletedEventArgs() With {
                 .Error = Nothing,
                 .Result = True,
-                .UserState = tup.Item7,
-                .EndDate = tup.Item6,
-                .Period = tup.Item4,
-                .Range = tup.Item3,
-                .SessionId = tup.Item1,
-                .StartDate = tup.Item5,
-                .Type = tup.Item2,
+                .UserState = state.Item7,
+                .EndDate = state.Item6,
+                .Period = state.Item4,
+                .Range = state.Item3,
+                .SessionId = state.Item1,
+                .StartDate = state.Item5,
+                .Type = state.Item2,
                 .UserStats = map
             }
             ' The cache is filled before the event is raised, so a handler that asks for the same
@@ -250,13 +249,13 @@ Partial Public Class PartnerService
             OnGetUserAdvancedStatsCompleted(New GetUserAdvancedStatsCompletedEventArgs() With {
                                             .Error = CreateErrorFromWebException(wex),
                                             .Result = False,
-                                            .UserState = tup.Item7,
-                                            .EndDate = tup.Item6,
-                                            .Period = tup.Item4,
-                                            .Range = tup.Item3,
-                                            .SessionId = tup.Item1,
-                                            .StartDate = tup.Item5,
-                                            .Type = tup.Item2,
+                                            .UserState = state.Item7,
+                                            .EndDate = state.Item6,
+                                            .Period = state.Item4,
+                                            .Range = state.Item3,
+                                            .SessionId = state.Item1,
+                                            .StartDate = state.Item5,
+                                            .Type = state.Item2,
                                             .UserStats = Nothing
                                         })
         Else
@@ -287,24 +286,24 @@ Partial Public Class PartnerService
     End Sub
 
     Private Sub MoveUpMediaInUserGalleryAsyncCallback(ByVal responseString As String, ByVal ex As Exception, ByVal stateObject As Object)
-        Dim tup As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
+        Dim state As Tuple(Of String, Integer, String, Object) = CType(stateObject, Tuple(Of String, Integer, String, Object))
         If ex Is Nothing Then
 
             ' Success here depends only on the request finishing without an exception. The
             ' response body is not read.
             Dim e = New MoveUpMediaInUserGalleryCompletedEventArgs() With {
                 .Error = Nothing,
-                .SessionId = tup.Item1,
-                .UserState = tup.Item4,
+                .SessionId = state.Item1,
+                .UserState = state.Item4,
                 .Result = True,
-                .GalleryId = tup.Item3,
-                .MediaId = tup.Item2
+                .GalleryId = state.Item3,
+                .MediaId = state.Item2
             }
 
             OnMoveUpMediaInUserGalleryCompleted(e)
         ElseIf TypeOf (ex) Is System.Net.WebException Then
             Dim wex = CType(ex, System.Net.WebException)
-            OnMoveUpMediaInUserGalleryCompleted(New MoveUpMediaInUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = tup.Item1, .UserState = tup.Item4, .Result = False, .GalleryId = tup.Item3, .MediaId = tup.Item2})
+            OnMoveUpMediaInUserGalleryCompleted(New MoveUpMediaInUserGalleryCompletedEventArgs() With {.Error = CreateErrorFromWebException(wex), .SessionId = state.Item1, .UserState = state.Item4, .Result = False, .GalleryId = state.Item3, .MediaId = state.Item2})
         Else
             Throw ex
         End If

@@ -172,9 +172,7 @@ Namespace Services.Implementations.Rest
                     _Requester.GetResponseAsync(RequestUrlHelper.GetUserGalleryMediasUrl(pageNumber, mediaPerPage, thumbnailSize, galleryId, detailLevel), sessionId,
                                                      AddressOf GetUserGalleryMediasAsyncCallback, Tuple.Create(sessionId, galleryId, pageNumber, mediaPerPage, thumbnailSize, detailLevel, userState), "GET", Nothing)
                 Else
-                    ' Despite its name, OnGetSearchResultsCompleted raises
-                    ' GetUserGalleryMediasCompleted.
-                    OnGetSearchResultsCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
+                    OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
                         .Error = Nothing,
                         .Result = True,
                         .MediaList = medias,
@@ -192,7 +190,7 @@ Namespace Services.Implementations.Rest
                     Dim httpException As Net.WebException = DirectCast(ex, Net.WebException)
                     ' NumberOfResults is -1 on every failure path, so -1 also marks a result count
                     ' that is unknown.
-                    OnGetSearchResultsCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
+                    OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
                         .Error = CreateErrorFromWebException(httpException),
                         .Result = False,
                         .MediaList = Nothing,
@@ -249,7 +247,7 @@ Namespace Services.Implementations.Rest
                         .SessionId = values.Item1,
                         .ThumbnailSize = values.Item5
                     }
-                    OnGetSearchResultsCompleted(e)
+                    OnGetUserGalleryMediasCompleted(e)
                 Else
                     Dim e As GetUserGalleryMediasCompletedEventArgs = New GetUserGalleryMediasCompletedEventArgs() With {
                         .Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
@@ -263,12 +261,12 @@ Namespace Services.Implementations.Rest
                         .SessionId = values.Item1,
                         .ThumbnailSize = values.Item5
                     }
-                    OnGetSearchResultsCompleted(e)
+                    OnGetUserGalleryMediasCompleted(e)
                 End If
             Else
                 If (TypeOf ex Is Net.WebException) Then
                     Dim httpException As Net.WebException = DirectCast(ex, Net.WebException)
-                    OnGetSearchResultsCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
+                    OnGetUserGalleryMediasCompleted(New GetUserGalleryMediasCompletedEventArgs() With {
                                                 .Error = CreateErrorFromWebException(httpException),
                                                 .Result = False,
                                                 .MediaList = Nothing,
@@ -289,7 +287,7 @@ Namespace Services.Implementations.Rest
         ''' <summary>
         ''' Raises the GetUserGalleryMediasCompleted event.
         ''' </summary>
-        Protected Sub OnGetSearchResultsCompleted(e As GetUserGalleryMediasCompletedEventArgs)
+        Protected Sub OnGetUserGalleryMediasCompleted(e As GetUserGalleryMediasCompletedEventArgs)
             RaiseEvent GetUserGalleryMediasCompleted(Me, e)
         End Sub
 

@@ -21,7 +21,7 @@ Namespace Services.Implementations.Rest
         ''' below throws InvalidCastException.
         ''' </summary>
         Private Sub GetMediaCompFromMediaUrlAsyncCallback(responseArray As Byte(), ex As Exception, stateObject As Object)
-            Dim tources = DirectCast(stateObject, Tuple(Of String, Object))
+            Dim state = DirectCast(stateObject, Tuple(Of String, Object))
             If ex Is Nothing Then
                 If responseArray IsNot Nothing Then
                     ' A body starting with this fixed three-byte marker is reported as error 101
@@ -31,40 +31,40 @@ Namespace Services.Implementations.Rest
                     If (responseArray.Length >= 3) AndAlso ((responseArray(0) = &H42) And (responseArray(1) = &H61) And (responseArray(2) = &H64)) Then
                         OnGetMediaCompFromMediaUrlCompleted(New GetMediaCompFromMediaUrlCompletedEventArgs() _
                                                       With {.Error = New [Error]() With {.Code = "101", .Message = TelrolinErrorMessages.GetMessageByErrorCode("101")},
-                                                            .UserState = tources.Item2,
+                                                            .UserState = state.Item2,
                                                             .Result = False,
                                                             .ImageArray = Nothing,
-                                                            .Url = tources.Item1})
+                                                            .Url = state.Item1})
                     Else
                         ' The URL is the cache key. The bytes are stored before the event is
                         ' raised, so a handler that asks for the same URL again can be served from
                         ' the cache.
-                        SetResultInCache("GetMediaCompFromMediaUrl", tources.Item1, responseArray)
+                        SetResultInCache("GetMediaCompFromMediaUrl", state.Item1, responseArray)
                         OnGetMediaCompFromMediaUrlCompleted(New GetMediaCompFromMediaUrlCompletedEventArgs() _
                                                         With {.Error = Nothing,
-                                                        .UserState = tources.Item2,
+                                                        .UserState = state.Item2,
                                                         .Result = True,
                                                         .ImageArray = responseArray,
-                                                        .Url = tources.Item1})
+                                                        .Url = state.Item1})
                     End If
                 Else
                     ' A Nothing body with no exception gets the default message and an empty error
                     ' code, so handlers cannot rely on Code being set.
                     OnGetMediaCompFromMediaUrlCompleted(New GetMediaCompFromMediaUrlCompletedEventArgs() _
                                                 With {.Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
-                                                .UserState = tources.Item2,
+                                                .UserState = state.Item2,
                                                 .Result = False,
                                                 .ImageArray = Nothing,
-                                                .Url = tources.Item1})
+                                                .Url = state.Item1})
                 End If
             ElseIf TypeOf ex Is Net.WebException Then
                 Dim wx = DirectCast(ex, Net.WebException)
                 OnGetMediaCompFromMediaUrlCompleted(New GetMediaCompFromMediaUrlCompletedEventArgs() _
                                                     With {.Error = CreateErrorFromWebException(wx),
                                                     .Result = False,
-                                                    .UserState = tources.Item2,
+                                                    .UserState = state.Item2,
                                                     .ImageArray = Nothing,
-                                                    .Url = tources.Item1})
+                                                    .Url = state.Item1})
             Else
                 ' Anything other than a WebException leaves the callback without raising the
                 ' completion event.
@@ -122,7 +122,7 @@ Namespace Services.Implementations.Rest
         End Sub
 
         Private Sub GetHomePageImagesAsyncCallback(responseString As String, ex As Exception, stateObject As Object)
-            Dim tources = DirectCast(stateObject, Tuple(Of Integer, Object))
+            Dim state = DirectCast(stateObject, Tuple(Of Integer, Object))
             If ex Is Nothing Then
                 ' Only Nothing counts as a parse failure. Any other result, even an empty array,
                 ' is mapped, cached and reported as success.
@@ -133,30 +133,30 @@ Namespace Services.Implementations.Rest
                     Dim imageEntities = AutoMapper.Mapper.Map(Of Collections.Generic.IEnumerable(Of Json.JsonObject), Collections.Generic.IEnumerable(Of Entities.HomeImage))(images)
                     ' The key is rebuilt from the language id in the state tuple, so it matches
                     ' the lookup in GetHomePageImagesAsync.
-                    SetResultInCache("GetHomePageImages", RequestUrlHelper.GetHomePageImagesUrl(tources.Item1), imageEntities)
+                    SetResultInCache("GetHomePageImages", RequestUrlHelper.GetHomePageImagesUrl(state.Item1), imageEntities)
 
                     OnGetHomePageImagesCompleted(New GetHomePageImagesCompletedEventArgs() _
                                                With {.Error = Nothing,
-                                                     .UserState = tources.Item2,
+                                                     .UserState = state.Item2,
                                                      .Result = True,
                                                      .Images = imageEntities,
-                                                     .LanguageId = tources.Item1})
+                                                     .LanguageId = state.Item1})
                 Else
                     OnGetHomePageImagesCompleted(New GetHomePageImagesCompletedEventArgs() _
                                                With {.Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
-                                                     .UserState = tources.Item2,
+                                                     .UserState = state.Item2,
                                                      .Result = False,
-                                                     .LanguageId = tources.Item1,
+                                                     .LanguageId = state.Item1,
                                                      .Images = Nothing})
                 End If
             ElseIf TypeOf ex Is Net.WebException Then
                 Dim wx = DirectCast(ex, Net.WebException)
                 OnGetHomePageImagesCompleted(New GetHomePageImagesCompletedEventArgs() _
                                              With {.Error = CreateErrorFromWebException(wx),
-                                                   .UserState = tources.Item2,
+                                                   .UserState = state.Item2,
                                                    .Result = False,
                                                    .Images = Nothing,
-                                                   .LanguageId = tources.Item1})
+                                                   .LanguageId = state.Item1})
             Else
                 ' Non-web exceptions propagate out of the callback with no completion event.
                 Throw ex
@@ -195,7 +195,7 @@ Namespace Services.Implementations.Rest
         End Sub
 
         Private Sub LoginUserAsyncCallback(responseString As String, ex As Exception, stateObject As Object)
-            Dim tources = DirectCast(stateObject, Tuple(Of String, Object))
+            Dim state = DirectCast(stateObject, Tuple(Of String, Object))
             If ex Is Nothing Then
                 Dim singleObject = _JsonParser.ParseIntoSingleObject(responseString)
                 ' A response with no session_token key is reported as a failure with the default
@@ -207,26 +207,26 @@ Namespace Services.Implementations.Rest
                     ' Error stays Nothing. Handlers must therefore check Result, not only Error.
                     OnLoginUserCompleted(New LoginUserCompletedEventArgs() _
                                         With {.Error = Nothing,
-                                              .UserState = tources.Item2,
+                                              .UserState = state.Item2,
                                               .Result = Not String.IsNullOrEmpty(sessionId),
                                               .SessionId = sessionId,
-                                              .Username = tources.Item1})
+                                              .Username = state.Item1})
                 Else
                     OnLoginUserCompleted(New LoginUserCompletedEventArgs() _
                                         With {.Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
-                                              .UserState = tources.Item2,
+                                              .UserState = state.Item2,
                                               .Result = False,
                                               .SessionId = Nothing,
-                                              .Username = tources.Item1})
+                                              .Username = state.Item1})
                 End If
             ElseIf TypeOf ex Is Net.WebException Then
                 Dim wx = DirectCast(ex, Net.WebException)
                 OnLoginUserCompleted(New LoginUserCompletedEventArgs() _
                                      With {.Error = CreateErrorFromWebException(wx),
-                                           .UserState = tources.Item2,
+                                           .UserState = state.Item2,
                                            .Result = False,
                                            .SessionId = Nothing,
-                                           .Username = tources.Item1})
+                                           .Username = state.Item1})
             Else
                 Throw ex
             End If
@@ -279,39 +279,39 @@ Namespace Services.Implementations.Rest
         End Sub
 
         Private Sub GetUserDataAsyncCallback(responseString As String, ex As Exception, stateObject As Object)
-            Dim tources = DirectCast(stateObject, Tuple(Of String, Object))
+            Dim state = DirectCast(stateObject, Tuple(Of String, Object))
             If ex Is Nothing Then
                 Dim singleObject = _JsonParser.ParseIntoSingleObject(responseString)
                 If singleObject IsNot Nothing Then
                     Dim userDataEntity = AutoMapper.Mapper.Map(Of Json.JsonObject, Entities.UserData)(singleObject)
                     ' Stored under the same (name, URL, session id) triple that GetUserDataAsync
                     ' looks up.
-                    SetResultInCache("GetUserData", RequestUrlHelper.GetUserDataUrl, tources.Item1, userDataEntity)
+                    SetResultInCache("GetUserData", RequestUrlHelper.GetUserDataUrl, state.Item1, userDataEntity)
 
                     OnGetUserDataCompleted(New GetUserDataCompletedEventArgs() _
                                            With {.Error = Nothing,
-                                                 .UserState = tources.Item2,
+                                                 .UserState = state.Item2,
                                                  .Result = True,
                                                  .UserData = userDataEntity,
-                                                 .SessionId = tources.Item1})
+                                                 .SessionId = state.Item1})
                 Else
                     ' Only a null parse result is a failure here. Any object that parses is mapped
                     ' and cached, whatever its keys.
                     OnGetUserDataCompleted(New GetUserDataCompletedEventArgs() _
                                         With {.Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
-                                              .UserState = tources.Item2,
+                                              .UserState = state.Item2,
                                               .Result = False,
                                               .UserData = Nothing,
-                                              .SessionId = tources.Item1})
+                                              .SessionId = state.Item1})
                 End If
             ElseIf TypeOf ex Is Net.WebException Then
                 Dim wx = DirectCast(ex, Net.WebException)
                 OnGetUserDataCompleted(New GetUserDataCompletedEventArgs() _
                                      With {.Error = CreateErrorFromWebException(wx),
-                                           .UserState = tources.Item2,
+                                           .UserState = state.Item2,
                                            .Result = False,
                                            .UserData = Nothing,
-                                           .SessionId = tources.Item1})
+                                           .SessionId = state.Item1})
             Else
                 Throw ex
             End If
@@ -357,38 +357,38 @@ Namespace Services.Implementations.Rest
         End Sub
 
         Private Sub GetUserStatsAsyncCallback(responseString As String, ex As Exception, stateObject As Object)
-            Dim tources = DirectCast(stateObject, Tuple(Of String, Object))
+            Dim state = DirectCast(stateObject, Tuple(Of String, Object))
             If ex Is Nothing Then
                 Dim singleObject = _JsonParser.ParseIntoSingleObject(responseString)
                 If singleObject IsNot Nothing Then
                     Dim userStatsEntity = AutoMapper.Mapper.Map(Of Json.JsonObject, Entities.UserStats)(singleObject)
                     ' Written before the event is raised, using the same key triple as the lookup
                     ' in GetUserStatsAsync.
-                    SetResultInCache("GetUserStats", RequestUrlHelper.GetUserDataUrl, tources.Item1, userStatsEntity)
+                    SetResultInCache("GetUserStats", RequestUrlHelper.GetUserDataUrl, state.Item1, userStatsEntity)
                     OnGetUserStatsCompleted(New GetUserStatsCompletedEventArgs() _
                                             With {.Error = Nothing,
-                                                  .UserState = tources.Item2,
+                                                  .UserState = state.Item2,
                                                   .Result = True,
                                                   .UserStats = userStatsEntity,
-                                                  .SessionId = tources.Item1})
+                                                  .SessionId = state.Item1})
                 Else
                     ' Same failure shape as the other callbacks: empty code, default message,
                     ' Result False.
                     OnGetUserStatsCompleted(New GetUserStatsCompletedEventArgs() _
                                         With {.Error = New [Error]() With {.Code = "", .Message = TelrolinErrorMessages.GetDefaultMessage()},
-                                              .UserState = tources.Item2,
+                                              .UserState = state.Item2,
                                               .Result = False,
                                               .UserStats = Nothing,
-                                              .SessionId = tources.Item1})
+                                              .SessionId = state.Item1})
                 End If
             ElseIf TypeOf ex Is Net.WebException Then
                 Dim wx = DirectCast(ex, Net.WebException)
                 OnGetUserStatsCompleted(New GetUserStatsCompletedEventArgs() _
                                      With {.Error = CreateErrorFromWebException(wx),
-                                           .UserState = tources.Item2,
+                                           .UserState = state.Item2,
                                            .Result = False,
                                            .UserStats = Nothing,
-                                           .SessionId = tources.Item1})
+                                           .SessionId = state.Item1})
             Else
                 Throw ex
             End If
