@@ -28,8 +28,7 @@ namespace EVROVAN.Json
         /// <returns>True if one of the keys exists</returns>
         public Boolean ContainsOneOfKey(IEnumerable<String> keys)
         {
-            var hasOneKey = keys.Where(k => ContainsKey(k)).Select(k => k).Any();
-            return hasOneKey;
+            return keys.Where(k => ContainsKey(k)).Any();
         }
     }
 }

@@ -80,12 +80,12 @@ namespace EVROVAN.Services.Implementations.Rest
             Mapper.CreateMap<JsonObject, IEnumerable<Language>>()
                 .ConvertUsing(a =>
                 {
-                    var langauges = a.GetValue<JsonObject>("languages", null);
-                    if (langauges == null)
+                    var languages = a.GetValue<JsonObject>("languages", null);
+                    if (languages == null)
                     {
                         return null;
                     }
-                    return langauges.Values.OfType<JsonObject>().Select(c => Mapper.Map<JsonObject, Language>(c));
+                    return languages.Values.OfType<JsonObject>().Select(c => Mapper.Map<JsonObject, Language>(c));
                 });
 
             Mapper.CreateMap<JsonObject, Language>()

@@ -18,7 +18,7 @@ namespace EVROVAN.Services.Implementations.Rest
 
         private void GetTagsAsyncCallback(string responseString, Exception ex, object stateObject)
         {
-            var megaObject = (Tuple<int, TagType, object>)stateObject;
+            var state = (Tuple<int, TagType, object>)stateObject;
             
             if (ex == null)
             {
@@ -26,16 +26,16 @@ namespace EVROVAN.Services.Implementations.Rest
                 if (objects != null)
                 {
                     var tagList = Mapper.Map<IEnumerable<JsonObject>, IEnumerable<Tag> >(objects);
-                    SetResultInCache("GetTags", RequestUrlHelper.GetTagsUrl(megaObject.Item1, megaObject.Item2), tagList);
+                    SetResultInCache("GetTags", RequestUrlHelper.GetTagsUrl(state.Item1, state.Item2), tagList);
 
                     OnGetTagsCompleted(new GetTagsCompletedEventArgs
                     {
                         Error = null,
-                        UserState = megaObject.Item3,
+                        UserState = state.Item3,
                         Result = true,
                         Tags = tagList,
-                        Type = megaObject.Item2,
-                        LanguageId = megaObject.Item1
+                        Type = state.Item2,
+                        LanguageId = state.Item1
                     });
                                                 
                 }
@@ -48,11 +48,11 @@ namespace EVROVAN.Services.Implementations.Rest
                             Code = "",
                             Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                        UserState = megaObject.Item3,
+                        UserState = state.Item3,
                         Result = false,
                         Tags = null,
-                        LanguageId = megaObject.Item1,
-                        Type = megaObject.Item2
+                        LanguageId = state.Item1,
+                        Type = state.Item2
                     });
                 }
             }
@@ -63,10 +63,10 @@ namespace EVROVAN.Services.Implementations.Rest
                 {
                     Error = CreateErrorFromWebException(error),
                     Result = false,
-                    UserState = megaObject.Item3,
+                    UserState = state.Item3,
                     Tags = null,   
-                    LanguageId = megaObject.Item1,
-                    Type = megaObject.Item2
+                    LanguageId = state.Item1,
+                    Type = state.Item2
                 });
             }
             else
@@ -175,22 +175,22 @@ namespace EVROVAN.Services.Implementations.Rest
 
         private void GetGalleriesAsyncCallback(string responseString, Exception ex, object stateObject)
         {
-            var megaObject = (Tuple<int, GalleryThumbnailSize, object>)stateObject;
+            var state = (Tuple<int, GalleryThumbnailSize, object>)stateObject;
             if (ex == null)
             {
                 var objects = _JsonParser.ParseIntoArrayObjects(responseString); 
                 if (objects != null)
                 {
                     var galleryList = Mapper.Map<IEnumerable<JsonObject>, IEnumerable<Gallery> >(objects);
-                    SetResultInCache("GetGalleries", RequestUrlHelper.GetGalleriesUrl(megaObject.Item1, megaObject.Item2), galleryList);
+                    SetResultInCache("GetGalleries", RequestUrlHelper.GetGalleriesUrl(state.Item1, state.Item2), galleryList);
 
                     OnGetGalleriesCompleted(new GetGalleriesCompletedEventArgs
                         {
                             Error = null,
-                            UserState = megaObject.Item3,
+                            UserState = state.Item3,
                             Result = true,
                             Galleries = galleryList,
-                            LanguageId = megaObject.Item1
+                            LanguageId = state.Item1
                         });
                         
                                                 
@@ -204,10 +204,10 @@ namespace EVROVAN.Services.Implementations.Rest
                             Code = "",
                             Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                        UserState = megaObject.Item3,
+                        UserState = state.Item3,
                         Result = false,
                         Galleries = null,
-                        LanguageId = megaObject.Item1
+                        LanguageId = state.Item1
                     });
                 }
             }
@@ -218,9 +218,9 @@ namespace EVROVAN.Services.Implementations.Rest
                 {
                     Error = CreateErrorFromWebException(error),
                     Result = false,
-                    UserState = megaObject.Item3,
+                    UserState = state.Item3,
                     Galleries = null,
-                    LanguageId = megaObject.Item1
+                    LanguageId = state.Item1
                 });
             }
             else
@@ -338,24 +338,24 @@ namespace EVROVAN.Services.Implementations.Rest
 
         private void GetSeasonalGalleriesAsyncCallback(string responseString, Exception ex, object stateObject)
         {
-            var megaObject = (Tuple<int, GalleryThumbnailSize, int?,object>)stateObject;
+            var state = (Tuple<int, GalleryThumbnailSize, int?,object>)stateObject;
             if (ex == null)
             {
                 var objects = _JsonParser.ParseIntoArrayObjects(responseString); 
                 if (objects != null)
                 {
                     var themeList = Mapper.Map<IEnumerable<JsonObject>, IEnumerable<GalleryTheme>>(objects);
-                    SetResultInCache("GetSeasonalGalleries", RequestUrlHelper.GetSeasonalGalleriesUrl(megaObject.Item1, megaObject.Item2,megaObject.Item3), themeList);
+                    SetResultInCache("GetSeasonalGalleries", RequestUrlHelper.GetSeasonalGalleriesUrl(state.Item1, state.Item2,state.Item3), themeList);
 
                     OnGetSeasonalGalleriesCompleted(new GetSeasonalGalleriesCompletedEventArgs
                     {
                         Error = null,
-                        UserState = megaObject.Item4,
+                        UserState = state.Item4,
                         Result = true,
                         GalleryThemes = themeList,
-                        LanguageId = megaObject.Item1,
-                        ThumbnailSize = megaObject.Item2,
-                        ThemeId = megaObject.Item3
+                        LanguageId = state.Item1,
+                        ThumbnailSize = state.Item2,
+                        ThemeId = state.Item3
                     });
                         
                                                 
@@ -369,12 +369,12 @@ namespace EVROVAN.Services.Implementations.Rest
                             Code = "",
                             Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                        UserState = megaObject.Item4,
+                        UserState = state.Item4,
                         Result = false,
                         GalleryThemes = null,
-                        LanguageId = megaObject.Item1,
-                        ThumbnailSize = megaObject.Item2,
-                        ThemeId = megaObject.Item3
+                        LanguageId = state.Item1,
+                        ThumbnailSize = state.Item2,
+                        ThemeId = state.Item3
                     });
                 }
             }
@@ -385,11 +385,11 @@ namespace EVROVAN.Services.Implementations.Rest
                 {
                     Error = CreateErrorFromWebException(error),
                     Result = false,
-                    UserState = megaObject.Item4,
+                    UserState = state.Item4,
                     GalleryThemes = null,
-                    LanguageId = megaObject.Item1,
-                    ThumbnailSize = megaObject.Item2,
-                    ThemeId = megaObject.Item3
+                    LanguageId = state.Item1,
+                    ThumbnailSize = state.Item2,
+                    ThemeId = state.Item3
                 });
             }
             else
@@ -501,22 +501,22 @@ namespace EVROVAN.Services.Implementations.Rest
 
         private void GetCountriesAsyncCallback(string responseString, Exception ex, object stateObject)
         {
-            var megaObject = (Tuple<int, object>)stateObject;
+            var state = (Tuple<int, object>)stateObject;
             if (ex == null)
             {
                 var objects = _JsonParser.ParseIntoArrayObjects(responseString); 
                 if (objects != null)
                 {
                     var countryList = Mapper.Map<IEnumerable<JsonObject>, IEnumerable<Country>>(objects);
-                    SetResultInCache("GetCountries", RequestUrlHelper.GetCountriesUrl(megaObject.Item1), countryList);
+                    SetResultInCache("GetCountries", RequestUrlHelper.GetCountriesUrl(state.Item1), countryList);
 
                     OnGetCountriesCompleted(new GetCountriesCompletedEventArgs
                         {
                             Error = null,
-                            UserState = megaObject.Item2,
+                            UserState = state.Item2,
                             Result = true,
                             Countries = countryList,
-                            LanguageId = megaObject.Item1
+                            LanguageId = state.Item1
                         });
                         
                                                 
@@ -530,10 +530,10 @@ namespace EVROVAN.Services.Implementations.Rest
                             Code = "",
                             Message = TelrolinErrorMessages.GetDefaultMessage()
                         },
-                        UserState = megaObject.Item2,
+                        UserState = state.Item2,
                         Result = false,
                         Countries = null,
-                        LanguageId = megaObject.Item1
+                        LanguageId = state.Item1
                     });
                 }
             }
@@ -544,9 +544,9 @@ namespace EVROVAN.Services.Implementations.Rest
                 {
                     Error = CreateErrorFromWebException(error),
                     Result = false,
-                    UserState = megaObject.Item2,
+                    UserState = state.Item2,
                     Countries = null,
-                    LanguageId = megaObject.Item1
+                    LanguageId = state.Item1
                 });
             }
             else

@@ -1,4 +1,3 @@
-using EVROVAN.Dto.Responses.Cdi;
 using EVROVAN.Entities;
 using AutoMapper;
 

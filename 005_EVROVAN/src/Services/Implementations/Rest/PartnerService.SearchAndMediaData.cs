@@ -6,7 +6,6 @@ using EVROVAN.Entities;
 using AutoMapper;
 using EVROVAN.Json;
 using EVROVAN.Services.EventArgs;
-using EVROVAN.Cache;
 using EVROVAN.Utilities;
 using System.Net;
 

@@ -11,12 +11,12 @@ namespace EVROVAN.Services.Implementations.Rest
 {
     internal sealed partial class PartnerServiceMapping
     {
-        private static IEnumerable<Media> ce(IEnumerable<JsonObject> items)
+        private static IEnumerable<Media> MapMediaList(IEnumerable<JsonObject> items)
         {
             return items.Select(item => Mapper.Map<JsonObject, Media>(item));
         }
 
-        private static void cg(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapKeywords(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -39,35 +39,33 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void cj(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapHasReleases(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
                 var flag = json.GetValue("has_releases", -1);
                 if (flag != -1)
                 {
-                    var result = flag != 0;
-                    return result;
+                    return flag != 0;
                 }
                 return null;
             });
         }
 
-        private static void cl(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapAvailableForSubscription(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
                 var flag = json.GetValue("available_for_subscription", -1);
                 if (flag != -1)
                 {
-                    var result = flag != 0;
-                    return result;
+                    return flag != 0;
                 }
                 return null;
             });
         }
 
-        private static void cn(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapMediaHeight(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -78,7 +76,7 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void cp(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapMediaWidth(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -89,27 +87,25 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void cr(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapCountry(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
-                var source = json;
-                if (source.ContainsOneOfKey(new[] { "country_id", "country_name" }))
+                if (json.ContainsOneOfKey(new[] { "country_id", "country_name" }))
                 {
                     var id = json.GetValue("country_id", -1);
                     var name = json.GetValue<string>("country_name", null);
-                    var country = new Country
+                    return new Country
                     {
                         Id = id,
                         Name = name
                     };
-                    return country;
                 }
                 return null;
             });
         }
 
-        private static void ct(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapRepresentativeSubCategories(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -122,7 +118,7 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void cw(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapConceptualSubCategories(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -135,7 +131,7 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void db(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapCreationDate(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -143,14 +139,13 @@ namespace EVROVAN.Services.Implementations.Rest
                 {
                     var text = json.GetValue<string>("creation_date", null);
                     var parts = text.Split('.');
-                    var date = DateTime.ParseExact(parts[0], "yyyy-M-dd HH:mm:ss", CultureInfo.InvariantCulture);
-                    return date;
+                    return DateTime.ParseExact(parts[0], "yyyy-M-dd HH:mm:ss", CultureInfo.InvariantCulture);
                 }
                 return null;
             });
         }
 
-        private static void dd(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapDownloads(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -160,7 +155,7 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void df(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapViews(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -170,89 +165,81 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void dh(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapAffiliationLink(IMemberConfigurationExpression<JsonObject> options)
         {
             options.MapFrom(json => WebHelper.ClearHtml(json.GetValue<string>("affiliation_link", null)));
         }
 
-        private static void di(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapThumbnail400(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
-                var source = json;
-                if (source.ContainsOneOfKey(new[] { "thumbnail_400_url", "thumbnail_400_height", "thumbnail_400_width" }))
+                if (json.ContainsOneOfKey(new[] { "thumbnail_400_url", "thumbnail_400_height", "thumbnail_400_width" }))
                 {
-                    var image = new Image
+                    return new Image
                     {
                         Height = json.GetValue("thumbnail_400_height", -1),
                         Url = WebHelper.ClearHtml(json.GetValue<string>("thumbnail_400_url", null)),
                         Width = json.GetValue("thumbnail_400_width", -1)
                     };
-                    return image;
                 }
                 return null;
             });
         }
 
-        private static void dk(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapThumbnail30(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
-                var source = json;
-                if (source.ContainsOneOfKey(new[] { "thumbnail_30_url", "thumbnail_30_height", "thumbnail_30_width" }))
+                if (json.ContainsOneOfKey(new[] { "thumbnail_30_url", "thumbnail_30_height", "thumbnail_30_width" }))
                 {
-                    var image = new Image
+                    return new Image
                     {
                         Height = json.GetValue("thumbnail_30_height", -1),
                         Url = WebHelper.ClearHtml(json.GetValue<string>("thumbnail_30_url", null)),
                         Width = json.GetValue("thumbnail_30_width", -1)
                     };
-                    return image;
                 }
                 return null;
             });
         }
 
-        private static void dm(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapThumbnail110(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
-                var source = json;
-                if (source.ContainsOneOfKey(new[] { "thumbnail_110_url", "thumbnail_110_height", "thumbnail_110_width" }))
+                if (json.ContainsOneOfKey(new[] { "thumbnail_110_url", "thumbnail_110_height", "thumbnail_110_width" }))
                 {
-                    var image = new Image
+                    return new Image
                     {
                         Height = json.GetValue("thumbnail_110_height", -1),
                         Url = WebHelper.ClearHtml(json.GetValue<string>("thumbnail_110_url", null)),
                         Width = json.GetValue("thumbnail_110_width", -1)
                     };
-                    return image;
                 }
                 return null;
             });
         }
 
-        private static void dp(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapThumbnail(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
-                var source = json;
-                if (source.ContainsOneOfKey(new[] { "thumbnail_url", "thumbnail_height", "thumbnail_html_tag", "thumbnail_width" }))
+                if (json.ContainsOneOfKey(new[] { "thumbnail_url", "thumbnail_height", "thumbnail_html_tag", "thumbnail_width" }))
                 {
-                    var image = new Image
+                    return new Image
                     {
                         Height = json.GetValue("thumbnail_height", -1),
                         HtmlTag = WebHelper.ClearHtml(json.GetValue<string>("thumbnail_html_tag", null)),
                         Url = WebHelper.ClearHtml(json.GetValue<string>("thumbnail_url", null)),
                         Width = json.GetValue("thumbnail_width", -1)
                     };
-                    return image;
                 }
                 return null;
             });
         }
 
-        private static void dr(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapMediaTypeId(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -263,7 +250,7 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void dt(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapMediaLicenses(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -292,47 +279,46 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void dw(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapCreator(IMemberConfigurationExpression<JsonObject> options)
         {
-            options.ResolveUsing(json => dx(json));
+            options.ResolveUsing(json => ParseCreator(json));
         }
 
-        private static User dx(JsonObject json)
+        private static User ParseCreator(JsonObject json)
         {
-            var user = new User
+            return new User
             {
                 Id = json.GetValue("creator_id", 0),
                 Name = json.GetValue<string>("creator_name", null)
             };
-            return user;
         }
 
-        private static void dy(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapTitle(IMemberConfigurationExpression<JsonObject> options)
         {
             options.MapFrom(json => json.GetValue<string>("title", null));
         }
 
-        private static void dz(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapMediaId(IMemberConfigurationExpression<JsonObject> options)
         {
             options.MapFrom(json => json.GetValue("id", 0));
         }
 
-        private static IEnumerable<License> ea(JsonObject json)
+        private static IEnumerable<License> MapLicenses(JsonObject json)
         {
             return json.Values.OfType<JsonObject>().Select(item => Mapper.Map<JsonObject, License>(item));
         }
 
-        private static void ec(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapPrice(IMemberConfigurationExpression<JsonObject> options)
         {
             options.MapFrom(json => json.GetValue("price", 0));
         }
 
-        private static void ed(IMemberConfigurationExpression<JsonObject> options)
+        private static void MapLicenseName(IMemberConfigurationExpression<JsonObject> options)
         {
             options.MapFrom(json => json.GetValue<string>("name", null));
         }
 
-        private static void ee(IMemberConfigurationExpression<JsonObject> options)
+        private static void ResolveWidth(IMemberConfigurationExpression<JsonObject> options)
         {
             options.ResolveUsing(json =>
             {
@@ -341,9 +327,9 @@ namespace EVROVAN.Services.Implementations.Rest
             });
         }
 
-        private static void eg(IMemberConfigurationExpression<JsonObject> options)
+        private static void ResolveRatio(IMemberConfigurationExpression<JsonObject> options)
         {
-            options.ResolveUsing(json => eh(json));
+            options.ResolveUsing(json => ParseRatio(json));
         }
     }
 }

@@ -196,7 +196,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 }
                 else
                 {
-                    this.OnGetSearchResultsCompleted(new GetUserGalleryMediasCompletedEventArgs
+                    this.OnGetUserGalleryMediasCompleted(new GetUserGalleryMediasCompletedEventArgs
                     {
                         Error = null,
                         Result = true,
@@ -216,7 +216,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 if (ex is System.Net.WebException)
                 {
                     System.Net.WebException wex = (System.Net.WebException)ex;
-                    this.OnGetSearchResultsCompleted(new GetUserGalleryMediasCompletedEventArgs
+                    this.OnGetUserGalleryMediasCompleted(new GetUserGalleryMediasCompletedEventArgs
                     {
                         Error = this.CreateErrorFromWebException(wex),
                         Result = false,
@@ -249,7 +249,7 @@ namespace EVROVAN.Services.Implementations.Rest
                     var mediaDocumentsList = singleObject.Values.OfType<JsonObject>().Select(i => (i));
                     var mediaList = Mapper.Map<IEnumerable<JsonObject>, IEnumerable<Media>>(mediaDocumentsList).ToList();
                     SetResultInCache("GetUserGalleryMedias", RequestUrlHelper.GetUserGalleryMediasUrl(state.Item3, state.Item4, state.Item5, state.Item2, state.Item6), state.Item1, new Tuple<IEnumerable<Media>, int>(mediaList, numberOfResults));
-                    OnGetSearchResultsCompleted(new GetUserGalleryMediasCompletedEventArgs
+                    OnGetUserGalleryMediasCompleted(new GetUserGalleryMediasCompletedEventArgs
                     {
                         Error = null,
                         Result = true,
@@ -265,7 +265,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 }
                 else
                 {
-                    OnGetSearchResultsCompleted(new GetUserGalleryMediasCompletedEventArgs
+                    OnGetUserGalleryMediasCompleted(new GetUserGalleryMediasCompletedEventArgs
                     {
                         Error = new Error {
                             Code = "",
@@ -288,7 +288,7 @@ namespace EVROVAN.Services.Implementations.Rest
                 if (ex is System.Net.WebException)
                 {
                     System.Net.WebException wex = (System.Net.WebException)ex;
-                    OnGetSearchResultsCompleted(new GetUserGalleryMediasCompletedEventArgs
+                    OnGetUserGalleryMediasCompleted(new GetUserGalleryMediasCompletedEventArgs
                     {
                         Error = this.CreateErrorFromWebException(wex),
                         Result = false,
@@ -310,7 +310,7 @@ namespace EVROVAN.Services.Implementations.Rest
         }
 
         #region Events
-        protected void OnGetSearchResultsCompleted(GetUserGalleryMediasCompletedEventArgs e)
+        protected void OnGetUserGalleryMediasCompleted(GetUserGalleryMediasCompletedEventArgs e)
         {
             if (GetUserGalleryMediasCompletedEvent != null)
                 GetUserGalleryMediasCompletedEvent(this, e);

@@ -24,7 +24,7 @@ namespace EVROVAN.Services.Implementations.Rest
         /// <summary>
         /// Mapper from JsonObject to Entities.User
         /// </summary>
-        public class _01_JsonObject_To_EntitiesUser : Profile
+        public class JsonObjectToUserProfile : Profile
         {
             public override string ProfileName
             {
@@ -74,7 +74,7 @@ namespace EVROVAN.Services.Implementations.Rest
         /// <summary>
         /// Mapper from JsonObject to Entities.UserAdvancedStatsData according to the requested stats
         /// </summary>
-        public class _02_JsonObject_To_EntitiesUserAdvancedStatsData : Profile
+        public class JsonObjectToUserAdvancedStatsDataProfile : Profile
         {
             public override string ProfileName
             {
