@@ -234,16 +234,15 @@ Namespace Services.Implementations.Rest
                 .ForMember(Function(a As Media) a.CreationDate, Sub(x) x.ResolveUsing(
                     Function(a As JsonObject) As Object
                         If (a.ContainsKey("creation_date")) Then
-                            Dim c As String = a.GetValue(Of String)("creation_date", Nothing)
+                            Dim text As String = a.GetValue(Of String)("creation_date", Nothing)
                             ' Everything after the first dot is dropped before parsing, so a
                             ' fractional-seconds part never reaches ParseExact. A missing or null
                             ' value is not guarded and will throw here.
-                            Dim c1 As String() = c.Split("."c)
+                            Dim parts As String() = text.Split("."c)
                             ' The month pattern is a single M, so the month may be one or two
                             ' digits. The day must be exactly two digits, and the hour uses the
                             ' 24-hour clock.
-                            Dim d As DateTime = DateTime.ParseExact(c1(0), "yyyy-M-dd HH:mm:ss", CultureInfo.InvariantCulture)
-                            Return d
+                            Return DateTime.ParseExact(parts(0), "yyyy-M-dd HH:mm:ss", CultureInfo.InvariantCulture)
                         End If
                         Return Nothing
                     End Function)) _
@@ -594,84 +593,84 @@ Namespace Services.Implementations.Rest
             ''' time range.
             ''' </summary>
             Public Function Convert(ByVal context As ResolutionContext) As System.Collections.Generic.IEnumerable(Of UserAdvancedStatsDetail) Implements Global.AutoMapper.ITypeConverter(Of System.Tuple(Of EVROVAN.Json.JsonObject, EVROVAN.Entities.UserStatsType, EVROVAN.Entities.UserStatsTimeRange), System.Collections.Generic.IEnumerable(Of EVROVAN.Entities.UserAdvancedStatsDetail)).Convert
-                Dim t As Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange) = context.SourceValue
-                Dim l As New List(Of UserAdvancedStatsDetail)
+                Dim source As Tuple(Of JsonObject, UserStatsType, UserStatsTimeRange) = context.SourceValue
+                Dim details As New List(Of UserAdvancedStatsDetail)
                 ' Each key is a period label whose format depends on the time range in Item3, and
                 ' each value is the statistic for that period. This is why a custom converter is
                 ' used instead of a member map.
-                For Each k As String In t.Item1.Keys.OfType(Of String)()
-                    ' A key that fails to split or convert leaves s as Nothing, so that period is
+                For Each key As String In source.Item1.Keys.OfType(Of String)()
+                    ' A key that fails to split or convert leaves detail as Nothing, so that period is
                     ' dropped instead of aborting the whole mapping. A time range not listed below
                     ' also yields no entries, which gives an empty list.
-                    Dim s As UserAdvancedStatsDetail = Nothing
-                    Select Case t.Item3
+                    Dim detail As UserAdvancedStatsDetail = Nothing
+                    Select Case source.Item3
                         Case UserStatsTimeRange.Day
                             ' Day keys are year-month-day. For example, the parts "2024", "3",
                             ' "15" give Year 2024, Month 3, Day 15. Extra parts beyond the third
                             ' are ignored.
-                            Dim ds As String() = k.Split("-")
-                            If (ds.Count > 2) Then
+                            Dim keyParts As String() = key.Split("-")
+                            If (keyParts.Count > 2) Then
                                 Try
-                                    s = New UserAdvancedStatsDayDetail With {.Day = CType(ds(2), Integer),
-                                                                             .Month = CType(ds(1), Integer),
-                                                                             .Year = CType(ds(0), Integer)}
+                                    detail = New UserAdvancedStatsDayDetail With {.Day = CType(keyParts(2), Integer),
+                                                                             .Month = CType(keyParts(1), Integer),
+                                                                             .Year = CType(keyParts(0), Integer)}
                                 Catch ex As Exception
-                                    s = Nothing
+                                    detail = Nothing
                                 End Try
                             End If
                         Case UserStatsTimeRange.Month
                             ' Month keys are a month name, a space, then the year. The name is
                             ' kept as text and only the year is converted to an integer.
-                            Dim ms As String() = k.Split(" ")
-                            If (ms.Count > 1) Then
+                            Dim keyParts As String() = key.Split(" ")
+                            If (keyParts.Count > 1) Then
                                 Try
-                                    s = New UserAdvancedStatsMonthDetail With {.Month = ms(0),
-                                   .Year = CType(ms(1), Integer)}
+                                    detail = New UserAdvancedStatsMonthDetail With {.Month = keyParts(0),
+                                   .Year = CType(keyParts(1), Integer)}
                                 Catch ex As Exception
-                                    s = Nothing
+                                    detail = Nothing
                                 End Try
                             End If
                         Case UserStatsTimeRange.Quarter
                             ' Quarter keys are year-quarter, so the parts "2024" and "2" give Year
                             ' 2024 and Quarter 2.
-                            Dim qs As String() = k.Split("-")
-                            If (qs.Count > 1) Then
+                            Dim keyParts As String() = key.Split("-")
+                            If (keyParts.Count > 1) Then
                                 Try
-                                    s = New UserAdvancedStatsQuarterDetail With {.Quarter = CType(qs(1), Integer),
-                                    .Year = CType(qs(0), Integer)}
+                                    detail = New UserAdvancedStatsQuarterDetail With {.Quarter = CType(keyParts(1), Integer),
+                                    .Year = CType(keyParts(0), Integer)}
                                 Catch ex As Exception
-                                    s = Nothing
+                                    detail = Nothing
                                 End Try
                             End If
                         Case UserStatsTimeRange.Week
                             ' Week keys are year-week, split the same way as quarters.
-                            Dim ws As String() = k.Split("-")
-                            If (ws.Count > 1) Then
+                            Dim keyParts As String() = key.Split("-")
+                            If (keyParts.Count > 1) Then
                                 Try
-                                    s = New UserAdvancedStatsWeekDetail With {.Week = CType(ws(1), Integer),
-                                    .Year = CType(ws(0), Integer)}
+                                    detail = New UserAdvancedStatsWeekDetail With {.Week = CType(keyParts(1), Integer),
+                                    .Year = CType(keyParts(0), Integer)}
                                 Catch ex As Exception
-                                    s = Nothing
+                                    detail = Nothing
                                 End Try
                             End If
                         Case UserStatsTimeRange.Year
                             Try
                                 ' Year keys are the bare year. Any key that is not an integer is
                                 ' skipped by the Catch.
-                                s = New UserAdvancedStatsYearDetail With {.Year = CType(k, Integer)}
+                                detail = New UserAdvancedStatsYearDetail With {.Year = CType(key, Integer)}
                             Catch ex As Exception
-                                s = Nothing
+                                detail = Nothing
                             End Try
                     End Select
-                    If (s IsNot Nothing) Then
+                    If (detail IsNot Nothing) Then
                         ' Values are parsed with the English culture, so "12.5" reads as 12.5
                         ' whatever the thread culture is. A value that fails to parse throws and
                         ' is not caught here.
-                        s.Value = Double.Parse(t.Item1.GetValue(Of String)(k, "0"), New CultureInfo("en"))
-                        l.Add(s)
+                        detail.Value = Double.Parse(source.Item1.GetValue(Of String)(key, "0"), New CultureInfo("en"))
+                        details.Add(detail)
                     End If
                 Next
-                Return l
+                Return details
             End Function
         End Class
 
