@@ -17,15 +17,11 @@ Friend Class JsonParser
         ' list.
         Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(jsonString), "jsonString must be not null")
 
-        Dim results As IEnumerable(Of JsonObject) = Nothing
-
         'removing white space
         jsonString = jsonString.Trim()
 
         ' pass this string to extractArrayJsonObjects which will further process it
-        results = ExtractArrayJsonObjects(jsonString)
-
-        Return results
+        Return ExtractArrayJsonObjects(jsonString)
 
     End Function
 
@@ -33,15 +29,11 @@ Friend Class JsonParser
 
         Contract.Requires(Of ArgumentNullException)(Not String.IsNullOrEmpty(jsonString), "jsonString must be not null")
 
-        Dim result As JsonObject = Nothing
-
         'removing white space
         jsonString = jsonString.Trim()
 
         ' pass this string to extractSingleJsonObject which will further process it
-        result = ExtractSingleJsonObject(jsonString)
-
-        Return result
+        Return ExtractSingleJsonObject(jsonString)
 
     End Function
 
