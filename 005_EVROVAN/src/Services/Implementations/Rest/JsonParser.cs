@@ -16,27 +16,19 @@ namespace EVROVAN.Services.Implementations.Rest
         {
             Contract.Requires<ArgumentNullException>(!String.IsNullOrEmpty(jsonString), "jsonString must be not null");
 
-            IEnumerable<JsonObject> result = null;
             jsonString = jsonString.Trim();
 
-            result = ExtractArrayJsonObjects(jsonString);
-
-
-            return result;
+            return ExtractArrayJsonObjects(jsonString);
         }
 
         public JsonObject ParseIntoSingleObject(string jsonString)
         {
             Contract.Requires<ArgumentNullException>(!String.IsNullOrEmpty(jsonString), "jsonString must be not null");
 
-            JsonObject result = null;
             jsonString = jsonString.Trim();
 
 
-            result = ExtractSingleJsonObject(jsonString);
-
-
-            return result;
+            return ExtractSingleJsonObject(jsonString);
         }
 
 
