@@ -7,8 +7,6 @@ Imports EVROVAN.Services.EventArgs
 Imports EVROVAN.Exceptions
 Imports EVROVAN.XmlRpc.Interfaces
 
-
-
 #End Region
 
 Namespace Services.Implementations.XmlRpc
