@@ -36,19 +36,19 @@ Namespace Services.Implementations.XmlRpc
 
             ' For this map, "nb_media", "name" and "id" are required. The id is kept as a string.
             Mapper.CreateMap(Of XmlRpcStruct, Gallery)().ForMember(Function(x) x.Thumbnail, Sub(x) x.ResolveUsing(Function(a)
-                                                                                                                     Dim b As Image = Nothing
+                                                                                                                     Dim thumbnail As Image = Nothing
                                                                                                                      ' A Thumbnail is built only when "thumbnail_url" is
                                                                                                                      ' present, and then the html tag, height and width
                                                                                                                      ' keys are required too. Without the url, Thumbnail
                                                                                                                      ' is Nothing.
                                                                                                                      If a.ContainsKey("thumbnail_url") Then
-                                                                                                                         b = New Image() With {
+                                                                                                                         thumbnail = New Image() With {
                                                                                                                              .Url = a("thumbnail_url").ToString(),
                                                                                                                              .HtmlTag = a("thumbnail_html_tag").ToString(),
                                                                                                                              .Height = CInt(a("thumbnail_height")),
                                                                                                                              .Width = CInt(a("thumbnail_width"))}
                                                                                                                      End If
-                                                                                                                     Return b
+                                                                                                                     Return thumbnail
                                                                                                                  End Function)) _
                                                         .ForMember(Function(x) x.Type, Sub(x) x.ResolveUsing(Function(a)
                                                                                                                 ' The state is compared as text, so both an integer
